@@ -2,6 +2,8 @@ Module ModLogging
 
     Public InternetStatus As InternetStatus_Struct
     Public LoggerStatus As Logger_Struct
+    ' The four statuses of a monitor (myPerformance(i)): not evaluated yet, normal, warning, error.
+    Public Const VeryGood As Integer = -1, Good As Integer = 0, Weak As Integer = 1, Bad As Integer = 2
 
     Public Structure Logger_Struct
         Public Severity As String
@@ -380,11 +382,11 @@ Module ModLogging
 
         If j <= 0 Then Exit Sub
 
-        ' With blnStateChanged set, a monitor is listed only when get_monitor_statechanged reports
+        ' With blnStateChanged set, a monitor is listed only when monitor_statechanged reports
         ' a change for it.
         For i = 1 To j
 
-            changed_etat = myPerformance.get_monitor_statechanged(i)
+            changed_etat = myPerformance.monitor_statechanged(i)
 
             Select Case myPerformance(i)
                 Case VeryGood

@@ -76,6 +76,74 @@ Module Module1
         End
     End Sub
 
+    ' ################## SETTINGS (ini file at cThisApp.strIniFilePath) ##################
+
+    ''' <summary>
+    ''' Reads the station, web logger, e-mail and scheduler settings. An absent file or key gives
+    ''' the default, and the start goes on.
+    ''' </summary>
+    Public Sub Ini_Read_part1()
+        Dim myIni As New IniFile(cThisApp.strIniFilePath)
+        With StationInfo
+            .Callsign = myIni.GetString("StationInfo", "Callsign", "")
+            .MH_Locator = myIni.GetString("StationInfo", "MH_Locator", "")
+            .QRG = myIni.GetString("StationInfo", "QRG", "")
+            .PHG = myIni.GetString("StationInfo", "PHG", "")
+            .StreetAddress = myIni.GetString("StationInfo", "StreetAddress", "")
+            .ContactInfo = myIni.GetString("StationInfo", "ContactInfo", "")
+            .Frequency = myIni.GetString("StationInfo", "Frequency", "")
+            .StationCode = myIni.GetString("StationInfo", "StationCode", "")
+            .IsRMSRelay = myIni.GetInteger("StationInfo", "IsRMSRelay", 0) <> 0
+        End With
+        AppEnvironment.strHostWebLogger = myIni.GetString("AppEnvironment", "HostWebLogger", "")
+        AppEnvironment.strWebLoggerPath = myIni.GetString("AppEnvironment", "WebLoggerPath", "")
+        With Email
+            .AddressFrom = myIni.GetString("Email", "AddressFrom", "")
+            .SMTP = myIni.GetString("Email", "SMTP", "")
+            .AddressTo = myIni.GetString("Email", "AddressTo", "")
+            .AddressCc = myIni.GetString("Email", "AddressCc", "")
+            .SubjectPrefix = myIni.GetString("Email", "SubjectPrefix", "")
+            .Username = myIni.GetString("Email", "Username", "")
+            .Password = myIni.GetString("Email", "Password", "")
+        End With
+        ' Intervals in minutes.
+        Scheduler.SendMailEvery = myIni.GetInteger("Scheduler", "SendMailEvery", 1440)
+        Scheduler.WebLoggerEvery = myIni.GetInteger("Scheduler", "WebLoggerEvery", 60)
+        Scheduler.SendInfoEvery = myIni.GetInteger("Scheduler", "SendInfoEvery", 15)
+    End Sub
+
+    ''' <summary>
+    ''' Writes back the settings that Ini_Read_part1 reads. Writing twice writes the same values.
+    ''' </summary>
+    Public Sub Ini_Write()
+        Dim myIni As New IniFile(cThisApp.strIniFilePath)
+        With StationInfo
+            myIni.WriteString("StationInfo", "Callsign", .Callsign)
+            myIni.WriteString("StationInfo", "MH_Locator", .MH_Locator)
+            myIni.WriteString("StationInfo", "QRG", .QRG)
+            myIni.WriteString("StationInfo", "PHG", .PHG)
+            myIni.WriteString("StationInfo", "StreetAddress", .StreetAddress)
+            myIni.WriteString("StationInfo", "ContactInfo", .ContactInfo)
+            myIni.WriteString("StationInfo", "Frequency", .Frequency)
+            myIni.WriteString("StationInfo", "StationCode", .StationCode)
+            myIni.WriteInteger("StationInfo", "IsRMSRelay", If(.IsRMSRelay, 1, 0))
+        End With
+        myIni.WriteString("AppEnvironment", "HostWebLogger", AppEnvironment.strHostWebLogger)
+        myIni.WriteString("AppEnvironment", "WebLoggerPath", AppEnvironment.strWebLoggerPath)
+        With Email
+            myIni.WriteString("Email", "AddressFrom", .AddressFrom)
+            myIni.WriteString("Email", "SMTP", .SMTP)
+            myIni.WriteString("Email", "AddressTo", .AddressTo)
+            myIni.WriteString("Email", "AddressCc", .AddressCc)
+            myIni.WriteString("Email", "SubjectPrefix", .SubjectPrefix)
+            myIni.WriteString("Email", "Username", .Username)
+            myIni.WriteString("Email", "Password", .Password)
+        End With
+        myIni.WriteInteger("Scheduler", "SendMailEvery", Scheduler.SendMailEvery)
+        myIni.WriteInteger("Scheduler", "WebLoggerEvery", Scheduler.WebLoggerEvery)
+        myIni.WriteInteger("Scheduler", "SendInfoEvery", Scheduler.SendInfoEvery)
+    End Sub
+
 
     Public Function InRange(ByVal strCardIDs As String, intChannel As Integer, _
                             intLower As Integer, intUpper As Integer) As Boolean
@@ -120,7 +188,7 @@ Module Module1
                                    & Windows.Forms.Application.CompanyName & "\" _
                                    & Windows.Forms.Application.ProductName
         AppDataPath = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData
-        AppDataPath = AppDataPath.Substring(0, AppDataPath.LastIndexOf("\")) ' vista compensation
+        AppDataPath = System.IO.Path.GetDirectoryName(AppDataPath) ' vista compensation
         Return AppDataPath
     End Function
 

@@ -689,7 +689,7 @@ Public Class clsOS_Performance
     End Get
   End Property
 
-  Public ReadOnly Property monitor_currentvalue(ByVal intMonitor As Integer) As Long
+  Public ReadOnly Property get_monitor_currentvalue(ByVal intMonitor As Integer) As Long
     Get
 
       If Not IsNothing(MonitorList) Then
@@ -713,7 +713,7 @@ Public Class clsOS_Performance
     End Get
 
   End Property
-  Public ReadOnly Property monitor_name(ByVal intMonitor As Integer) As String
+  Public ReadOnly Property get_monitor_name(ByVal intMonitor As Integer) As String
     Get
 
       If Not IsNothing(MonitorList) Then
@@ -743,7 +743,7 @@ Public Class clsOS_Performance
     End Get
 
   End Property
-  Public ReadOnly Property monitor_type(ByVal intMonitor As Integer) As String
+  Public ReadOnly Property get_monitor_type(ByVal intMonitor As Integer) As String
     Get
 
       If Not IsNothing(MonitorList) Then
@@ -809,7 +809,7 @@ Public Class clsOS_Performance
     End Get
 
   End Property
-  Public ReadOnly Property monitor_CLI(ByVal intMonitor As Integer) As String
+  Public ReadOnly Property get_monitor_CLI(ByVal intMonitor As Integer) As String
     Get
 
       If Not IsNothing(MonitorList) Then
@@ -829,7 +829,7 @@ Public Class clsOS_Performance
     End Get
 
   End Property
-  Public ReadOnly Property monitor_status_text(ByVal intMonitor As Integer) As String
+  Public ReadOnly Property get_monitor_status_text(ByVal intMonitor As Integer) As String
     Get
       Dim Value As String
 
@@ -1029,8 +1029,13 @@ Public Class clsOS_Performance
     Public ReadOnly Property DriveC_FreeMB() As Integer
         Get
             Dim d As IO.DriveInfo
-            d = My.Computer.FileSystem.GetDriveInfo("C:\")
-            Return d.TotalFreeSpace / (1024 ^ 2)
+            ' Where there is no drive C: (as under Mono), the free space is unknown: -1.
+            Try
+                d = My.Computer.FileSystem.GetDriveInfo("C:\")
+                Return d.TotalFreeSpace / (1024 ^ 2)
+            Catch ex As Exception
+                Return -1
+            End Try
         End Get
     End Property
 

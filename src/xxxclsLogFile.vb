@@ -326,9 +326,9 @@ Public Class xxxclsLogFile
             ' Monitors are numbered from 1 to monitor_count.
             For i = 1 To intMaxCount
 
-                blnSomeStateSourceMet = myPerformance.get_monitor_statechanged(i)
+                blnSomeStateSourceMet = myPerformance.monitor_statechanged(i)
 
-                Select Case myPerformance.monitor_state(i)
+                Select Case myPerformance(i)
                     Case StateManager.StateMachine.SM_STATE_NORMAL       'state normal
                         'nothing to report
                     Case StateManager.StateMachine.SM_STATE_INFORMATIONAL
