@@ -219,6 +219,33 @@ Public Class Form1
 
     End Sub
 
+    ''' <summary>
+    ''' Runs the monitors each minute, reports their state changes, redraws the window and counts the
+    ''' periodic reports down.
+    ''' </summary>
+    Private Sub tmrEveryMinute_Tick(sender As Object, e As EventArgs)
+        Scheduler.Minute += 1
+        myPerformance.do_monitor(Scheduler.Minute)
+        If myPerformance.monitor_StateChanged Then websend_monitors(True)
+        display_general()
+        display_monitors()
+
+        If CountDown(Scheduler.TimeToWebLogger, Scheduler.WebLoggerEvery) Then websend_monitors(False)
+        If CountDown(Scheduler.TimeToSendMail, Scheduler.SendMailEvery) Then do_sendmail()
+        If CountDown(Scheduler.TimeToSendInfo, Scheduler.SendInfoEvery) Then WebSendInfo()
+    End Sub
+
+    ''' <summary>
+    ''' Counts a countdown of minutes down by one. At zero it starts again from its interval and
+    ''' returns True.
+    ''' </summary>
+    Private Function CountDown(ByRef lngTimeTo As Long, ByVal intEvery As Integer) As Boolean
+        lngTimeTo -= 1
+        If lngTimeTo > 0 Then Return False
+        lngTimeTo = intEvery
+        Return True
+    End Function
+
     Private Sub Button3_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' start monitors
         myPerformance.start_monitors()
