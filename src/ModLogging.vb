@@ -486,7 +486,7 @@ Module ModLogging
 
                 strCleanBuffer = Mid(strResponse, _
                                      intStartSequence + _
-                                     Len("Command: SET "), _
+                                     Len("OK : Command: SET "), _
                                      Len(strResponse) - _
                                      intStartSequence - _
                                      Len("Command: SET "))
