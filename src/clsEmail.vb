@@ -15,7 +15,8 @@ Public Class clsEmail
         Try
             Using myMessage As New MailMessage(strAddressFrom, strAddressTo, strSubject, strBody)
                 If strAddressCc <> "" Then myMessage.CC.Add(strAddressCc)
-                myMessage.Attachments.Add(New Attachment(strAttachmentPath))
+                ' Attached from a copy in memory: the file stays free for the log's next line.
+                myMessage.Attachments.Add(New Attachment(New IO.MemoryStream(IO.File.ReadAllBytes(strAttachmentPath)), IO.Path.GetFileName(strAttachmentPath)))
                 Dim mySmtp As New SmtpClient(strSMTP)
                 If strUsername <> "" Then mySmtp.Credentials = New System.Net.NetworkCredential(strUsername, strPassword)
                 mySmtp.Send(myMessage)
