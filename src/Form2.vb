@@ -77,8 +77,9 @@ Public Class Form2
         ' Interval
         nud_interval(intMonitor) = New NumericUpDown
         With nud_interval(intMonitor)
-            ' Value must lie within the default range 0 to 100, or NumericUpDown throws
-            ' ArgumentOutOfRangeException.
+            ' The range takes any reading, such as free memory in MB or -1 for none.
+            .Minimum = Long.MinValue
+            .Maximum = Long.MaxValue
             .Value = New Decimal(Module1.myPerformance.get_monitor_currentvalue(intMonitor))
             .Location = New Point(500, 33 + (intMonitor * 15))
             .Parent = Me
