@@ -31,6 +31,9 @@ fi
 cert-sync --quiet --user "$certs/ca.pem" >/dev/null
 
 # The servers: web logger (https://localhost:8443), update site proxy (port 3128), SMTP (port 25).
+for port in 8443 3128 25; do
+  ! (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null || { echo "port $port is in use: stop what holds it" >&2; exit 1; }
+done
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null || true' EXIT
 dotnet "$top/stubs/WebStubs/bin/Debug/net10.0/WebStubs.dll" "$STUBS_DATA" 8443 "$certs/server.pem" "$certs/server.key" 3128 \
@@ -40,13 +43,14 @@ dotnet "$top/stubs/WebStubs/bin/Debug/net10.0/WebStubs.dll" "$STUBS_DATA" 8443 "
 for port in 8443 3128 25; do
   for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null && break; sleep 0.2; done
 done
+kill -0 "${pids[@]}" || { echo "a stand-in did not start: see $STUBS_DATA/*.log" >&2; exit 1; }
 
 export MONO_IOMAP=all http_proxy=http://127.0.0.1:3128 no_proxy=localhost PATH="$top/stubs/path:$PATH"
 display=(); [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a -s "-screen 0 1024x768x24")
 case "$mode" in
   test)
     "${display[@]}" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
-      "$top/tests/bin/Debug/net48/Monitor.Tests.dll" -noappdomain -parallel none ;;
+      "$top/tests/bin/Debug/net48/Monitor.Tests.dll" -noappdomain -parallel none "${@:2}" ;;
   start)
     mkdir -p "$settings"
     cp -n "$top"/src/bin/Debug/net48/Settings/* "$settings/"
