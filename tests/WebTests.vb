@@ -1,0 +1,97 @@
+''' <summary>
+''' The web logger on this machine, the update site and the installer that an update starts.
+''' </summary>
+Public Class WebTests
+
+    Private ReadOnly strWebLogger As String = Path.Combine(StubsData, "weblogger")
+
+    <Fact>
+    Public Sub Start_RegistersTheStation()
+        OnUi(Sub() MainForm())
+        Dim strInfo() As String = File.ReadAllLines(Path.Combine(strWebLogger, "stations", "TST01.txt"))
+        Assert.Contains("callsign=PA0TST", strInfo)
+        Assert.Contains("stationcode=TST01", strInfo)
+        Assert.Contains("mhlocator=JO22NC", strInfo)
+        Assert.Equal("OK : station info stored", InternetStatus.strRegisterStatus)
+    End Sub
+
+    <Fact>
+    Public Sub Log_WritesTheDaysFileAndOneWebRecord_AndSaysSoWhenTheWebLoggerIsDown()
+        Dim intBefore As Integer = WebRecords().Length
+        Assert.Matches("^Log:[-0-9 :]+ - W - Test : Test event reaches the logger\r?\n$", NewLog(Sub() Log("Test event reaches the logger", "Test", "W")))
+        Dim strNew() As String = WebRecords().Skip(intBefore).ToArray()
+        Assert.Single(strNew)
+        Assert.Matches("^TST01\t[-0-9 :]+\tW\tTest event reaches the logger$", strNew(0))
+
+        Dim strHost As String = AppEnvironment.strHostWebLogger
+        AppEnvironment.strHostWebLogger = "localhost:1"
+        Try
+            Assert.Matches("^Log:[-0-9 :]+ - E - Test : Test event without logger\r?\nLog:[-0-9 :]+ - E - Test : Failed to log to WebLogger, network down\?\r?\n$",
+                           NewLog(Sub() Log("Test event without logger", "Test", "E")))
+        Finally
+            AppEnvironment.strHostWebLogger = strHost
+        End Try
+        Assert.Equal(intBefore + 1, WebRecords().Length)
+    End Sub
+
+    <Fact>
+    Public Sub WebCommand_StoresTheCommandQueuedForTheStation()
+        Dim strQueue As String = Path.Combine(strWebLogger, "commands", "TST01.txt")
+        File.WriteAllText(strQueue, "RESTART MONITOR")
+        OnUi(Sub()
+                 MainForm()
+                 RemoteCommand.strCommand = ""
+                 Assert.True(WebCommand())
+                 Assert.Equal("RESTART MONITOR", RemoteCommand.strCommand)
+                 Assert.True(WebCommand())
+                 Assert.Equal("OK : No command", InternetStatus.strCommandStatus)
+             End Sub)
+        Assert.False(File.Exists(strQueue))
+    End Sub
+
+    <Fact>
+    Public Sub CheckReloadProfile_LogsWhetherTheServersProfileDiffers()
+        Dim strHeld As String = Path.Combine(strWebLogger, "profiles", "TST01.txt")
+        Try
+            Dim myForm As Form1 = Nothing
+            OnUi(Sub() myForm = MainForm())
+            File.WriteAllLines(strHeld, {"Station", "2.0"})
+            Assert.Contains(" - I - Program : Monitor profile check : OK : Profile needs update to Station version 2.0",
+                            NewLog(Sub() Raise(myForm, "CheckReloadProfileToolStripMenuItem_Click")))
+            File.WriteAllLines(strHeld, {"Station", "1.0"})
+            Assert.Contains(" - I - Program : Monitor profile check : OK : Profile up to date",
+                            NewLog(Sub() Raise(myForm, "CheckReloadProfileToolStripMenuItem_Click")))
+            Assert.Contains("ProfileName=Station Version 1.0", myForm.rtbOverallStatus.Text)
+        Finally
+            File.Delete(strHeld)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CheckForUpdate_StartsTheInstallerOnlyForANewerVersion()
+        Dim strInfo As String = Path.Combine(StubsData, "site", "www.velsavio.example", "downloads", "update_info3.txt")
+        Dim strRecord As String = Path.Combine(StubsData, "installer.txt")
+        Dim strShipped As String = File.ReadAllText(strInfo)
+        ' The running program is the test runner: the update site offers a version of it.
+        Dim strProgram As String = Application.ExecutablePath
+        Dim myVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(strProgram)
+        Dim offer = Sub(intMajor As Integer) File.WriteAllLines(strInfo, {
+            "[Application_" & Path.GetFileNameWithoutExtension(strProgram) & "]", "Name=Test", "InstallFile=installer.exe",
+            "Available_Version=" & intMajor & "." & myVersion.ProductMinorPart & "." & myVersion.ProductBuildPart & "." & myVersion.ProductPrivatePart})
+        File.Delete(strRecord)
+        Try
+            Dim myForm As Form1 = Nothing
+            OnUi(Sub() myForm = MainForm())
+            offer(myVersion.ProductMajorPart)
+            Assert.Equal({Path.GetFileNameWithoutExtension(strProgram) & ", manual check for update: No update available"},
+                         Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick()))
+            offer(myVersion.ProductMajorPart + 1)
+            Assert.Empty(Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick()))
+            Assert.True(WaitFor(Function() File.Exists(strRecord)))
+            Assert.EndsWith(" " & strProgram, Assert.Single(File.ReadAllLines(strRecord)))
+        Finally
+            File.WriteAllText(strInfo, strShipped)
+        End Try
+    End Sub
+
+End Class
