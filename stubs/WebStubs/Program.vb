@@ -86,11 +86,13 @@ Module Program
         Dim myQuery As Specialized.NameValueCollection = Web.HttpUtility.ParseQueryString(myUrl.Query)
         Dim strStation As String = myQuery("stationcode")
         Dim strFolder As String = Path.Combine(strData, "weblogger")
+        ' The site's own page: its root, with or without the closing "/".
+        If Not strPage.EndsWith(".php") Then
+            Return "<html><head><title>Web logger</title></head><body><h1>Web logger</h1><p>Stations: " &
+                   String.Join(", ", Directory.GetFiles(Path.Combine(strFolder, "stations")).Select(Function(f) Path.GetFileNameWithoutExtension(f))) &
+                   "</p></body></html>"
+        End If
         Select Case strPage
-            Case ""
-                Return "<html><head><title>Web logger</title></head><body><h1>Web logger</h1><p>Stations: " &
-                       String.Join(", ", Directory.GetFiles(Path.Combine(strFolder, "stations")).Select(Function(f) Path.GetFileNameWithoutExtension(f))) &
-                       "</p></body></html>"
             Case "logdata.php", "sendinfo.php", "remote_command.php", "monitor_profile.php"
                 If String.IsNullOrEmpty(strStation) Then Return "ERROR : stationcode missing"
             Case Else
