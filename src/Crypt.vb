@@ -13,14 +13,11 @@ Module Crypt
     End Function
 
     ''' <summary>
-    ''' A SHA-256 hash (hex) of the processor ID and the serial number; the IDs of this machine
-    ''' unless others are given.
+    ''' A SHA-256 hash (hex) of this machine's processor ID and serial number.
     ''' </summary>
-    Public Function unique_string(Optional ByVal strCpuId As String = Nothing, Optional ByVal strSerialNumber As String = Nothing) As String
-        If strCpuId Is Nothing Then strCpuId = CpuId()
-        If strSerialNumber Is Nothing Then strSerialNumber = SystemSerialNumber()
+    Public Function unique_string() As String
         Using mySha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
-            Dim bytHash() As Byte = mySha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(strCpuId & "|" & strSerialNumber))
+            Dim bytHash() As Byte = mySha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(CpuId() & "|" & SystemSerialNumber()))
             Return BitConverter.ToString(bytHash).Replace("-", "")
         End Using
     End Function

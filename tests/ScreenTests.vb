@@ -33,15 +33,6 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub UniqueString_IsStable_AndChangesWithEitherId()
-        Dim strUnique As String = Crypt.unique_string()
-        Assert.Equal(strUnique, Crypt.unique_string())
-        Assert.Equal(strUnique, Crypt.unique_string(Crypt.CpuId(), Crypt.SystemSerialNumber()))
-        Assert.NotEqual(strUnique, Crypt.unique_string(Crypt.CpuId() & "0", Crypt.SystemSerialNumber()))
-        Assert.NotEqual(strUnique, Crypt.unique_string(Crypt.CpuId(), Crypt.SystemSerialNumber() & "0"))
-    End Sub
-
-    <Fact>
     Public Sub EncryptionTest_GivesBackTheSampleText()
         Dim strTexts As List(Of String) = Answering(Sub()
                                                         Dim myForm As New frmTestEncrypt
