@@ -113,7 +113,8 @@ Public Class SchedulerTests
                      WebSendInfo()
                  End Try
              End Sub)
-        Assert.Contains(WebRecords().Skip(intBefore), Function(strRecord) strRecord.Contains(vbTab & "OS Monitor "))
+        ' The full report reads "OS Monitor  " and its monitors; "OS Monitor started" is the program's start.
+        Assert.Contains(WebRecords().Skip(intBefore), Function(strRecord) strRecord.Contains(vbTab & "OS Monitor  "))
         Assert.True(WaitFor(Function() Directory.GetFiles(strMailbox).Length = intMails + 1))
     End Sub
 
