@@ -2,8 +2,10 @@ Module ModLogging
 
     Public InternetStatus As InternetStatus_Struct
     Public LoggerStatus As Logger_Struct
-    ' The four statuses of a monitor (myPerformance(i)): not evaluated yet, normal, warning, error.
-    Public Const VeryGood As Integer = -1, Good As Integer = 0, Weak As Integer = 1, Bad As Integer = 2
+    ' The four statuses of a monitor (myPerformance(i)), as StateManager.StateMachine defines them:
+    ' not evaluated yet, normal, warning, error.
+    Public Const VeryGood As Integer = StateManager.StateMachine.SM_STATE_NORMAL, Good As Integer = StateManager.StateMachine.SM_STATE_INFORMATIONAL,
+                 Weak As Integer = StateManager.StateMachine.SM_STATE_WARNING, Bad As Integer = StateManager.StateMachine.SM_STATE_ERROR
 
     Public Structure Logger_Struct
         Public Severity As String
