@@ -87,9 +87,8 @@ Module ModLogging
         End Select
 
 
-        ' The fields are joined with "|" and split again in WebLogger. A "|" inside the event text
-        ' shifts the fields, so the severity read there is no longer "I", "W" or "E" and nothing
-        ' is sent.
+        ' The fields are joined with "|" and split again in WebLogger, which takes the last field as
+        ' the severity, so a "|" inside the event text stays in the text.
         If WebLogger(AppEnvironment.strHostWebLogger & "|" & StationInfo.StationCode & "|" & _
                       strEventText & "|" & strSeverity) Then
             ' webweblog message send succesfully
@@ -172,8 +171,9 @@ Module ModLogging
     End Function
 
     ''' <summary>
-    ''' Expects "server|station|text|severity" with at least four fields, otherwise the indexing
-    ''' below throws. Returns True only when WebSend succeeds or when the severity is skipped.
+    ''' Expects "server|station|text|severity"; the last field is the severity and all between
+    ''' the station and it the text. With fewer than three fields the indexing below throws.
+    ''' Returns True only when WebSend succeeds or when the severity is skipped.
     ''' </summary>
     Public Function WebLogger(ByVal strCommand As String) As Boolean
 #If DEBUG Then
@@ -207,8 +207,8 @@ Module ModLogging
 
         strDestination = Trim(strCurrentLine(0))
         strLocation = Trim(strCurrentLine(1))
-        strStatus = Trim(strCurrentLine(2))
-        strSeverity = Trim(strCurrentLine(3))
+        strStatus = Trim(String.Join("|", strCurrentLine, 2, strCurrentLine.Length - 3))
+        strSeverity = Trim(strCurrentLine(strCurrentLine.Length - 1))
 
 #If DEBUG Then
         strDebug = strDebug & "Using these arguments" & vbCrLf & _
@@ -232,10 +232,10 @@ Module ModLogging
 
         strArray = cThisApp.webProtocol & strDestination & "/" & AppEnvironment.strWebLoggerPath & _
                    "/logdata.php?majic=" & strPW & _
-                    "&stationcode=" & strLocation & _
-                    "&datetime=" & strCreDate & _
-                    "&status=" & strStatus & _
-                    "&severity=" & strSeverity & "&UTC_Offset=" & UTC_Offset_seconds()
+                    "&stationcode=" & Uri.EscapeDataString(strLocation) & _
+                    "&datetime=" & Uri.EscapeDataString(strCreDate) & _
+                    "&status=" & Uri.EscapeDataString(strStatus) & _
+                    "&severity=" & Uri.EscapeDataString(strSeverity) & "&UTC_Offset=" & UTC_Offset_seconds()
 
         'stuur de webcommand
         If WebSend(strArray) Then
@@ -263,15 +263,15 @@ Module ModLogging
         If StationInfo.IsRMSRelay Then intIsRMSRelay = 1
         strArray = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
                    "/sendinfo.php?majic=" & strPW & _
-                    "&callsign=" & StationInfo.Callsign & _
-                    "&stationcode=" & StationInfo.StationCode & _
-                    "&contact=" & StationInfo.ContactInfo & _
-                    "&address=" & StationInfo.StreetAddress & _
-                    "&mhlocator=" & StationInfo.MH_Locator & _
-                    "&phg=" & StationInfo.PHG & _
-                    "&frequency=" & StationInfo.Frequency & _
+                    "&callsign=" & Uri.EscapeDataString(StationInfo.Callsign) & _
+                    "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) & _
+                    "&contact=" & Uri.EscapeDataString(StationInfo.ContactInfo) & _
+                    "&address=" & Uri.EscapeDataString(StationInfo.StreetAddress) & _
+                    "&mhlocator=" & Uri.EscapeDataString(StationInfo.MH_Locator) & _
+                    "&phg=" & Uri.EscapeDataString(StationInfo.PHG) & _
+                    "&frequency=" & Uri.EscapeDataString(StationInfo.Frequency) & _
                     "&rmsrelay=" & intIsRMSRelay & _
-                    "&swversion=" & cThisApp.strTitle & _
+                    "&swversion=" & Uri.EscapeDataString(cThisApp.strTitle) & _
                     "&utc_offset=" & UTC_Offset_seconds()
 
 
@@ -473,7 +473,7 @@ Module ModLogging
 
         strArray = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
                    "/remote_command.php?majic=" & strPW & _
-                    "&stationcode=" & StationInfo.StationCode
+                    "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode)
 
         If WebSend(strArray) Then
 
@@ -537,9 +537,9 @@ Module ModLogging
 
         strArray = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
                     "/monitor_profile.php?" & _
-                    "stationcode=" & StationInfo.StationCode & _
-                    "&profilename=" & StationInfo.ProfileName & _
-                    "&profileversion=" & StationInfo.ProfileVersion
+                    "stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) & _
+                    "&profilename=" & Uri.EscapeDataString(StationInfo.ProfileName) & _
+                    "&profileversion=" & Uri.EscapeDataString(StationInfo.ProfileVersion)
 
         If WebSend(strArray) Then
 
@@ -554,7 +554,7 @@ Module ModLogging
 
                 strCleanBuffer = Mid(strResponse, _
                                      intStartSequence + _
-                                     Len("Command: SET "), _
+                                     Len("OK : Profile needs update"), _
                                      Len(strResponse) - _
                                      intStartSequence - _
                                      Len("Command: SET "))

@@ -46,7 +46,7 @@ Public Class xxxclsLogFile
             Dim ts As TimeSpan
 
             For Each fi In aryFi
-                If fi.Name.Contains(cThisApp.strLogfileName) Then
+                If fi.Name.Contains(cThisApp.strLogfileNamePrefix) Then
                     ts = Now - fi.CreationTime
                     ' TimeSpan.Days counts whole days, so a file created 14 days and 23 hours ago
                     ' is kept. Deletion starts at 15 full days, measured from creation time.
@@ -167,15 +167,15 @@ Public Class xxxclsLogFile
         If Right(str, 1) = """" Then
             str = Mid(str, 1, Len(str) - 1)
         End If
-        ' Fields are read by position: 0 is the host, 1 the station code, 2 the event text and 3
-        ' the severity, whatever the variable names say. Fewer than four fields raise
-        ' IndexOutOfRangeException, which is not caught here.
+        ' Fields are read by position: 0 is the host, 1 the station code, the last the severity and
+        ' all between them the event text, whatever the variable names say. Fewer than three fields
+        ' raise an exception, which is not caught here.
         pstr = str.Split("|"c)
 
         strStationCode = Trim(pstr(0))
         strCommandStatus = Trim(pstr(1))
-        strCommandSeverity = Trim(pstr(2))
-        strCommandDateTime = Trim(pstr(3))
+        strCommandSeverity = Trim(String.Join("|", pstr, 2, pstr.Length - 3))
+        strCommandDateTime = Trim(pstr(pstr.Length - 1))
 
         strResponse = strResponse & "Using these arguments" & vbNewLine _
                     & "  Server        --> " & strStationCode & vbNewLine _
@@ -190,10 +190,10 @@ Public Class xxxclsLogFile
                 strDateTime = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
                 f = cThisApp.webProtocol & strStationCode & "/" _
                     & AppEnvironment.strWebLoggerPath & "/logdata.php?majic=" & strKey _
-                    & "&stationcode=" & strCommandStatus _
-                    & "&datetime=" & strDateTime _
-                    & "&status=" & strCommandSeverity _
-                    & "&severity=" & strCommandDateTime
+                    & "&stationcode=" & Uri.EscapeDataString(strCommandStatus) _
+                    & "&datetime=" & Uri.EscapeDataString(strDateTime) _
+                    & "&status=" & Uri.EscapeDataString(strCommandSeverity) _
+                    & "&severity=" & Uri.EscapeDataString(strCommandDateTime)
 
                 If WebSend(f) Then
                     webloggeroutput = True
@@ -221,14 +221,14 @@ Public Class xxxclsLogFile
         End If
 
         f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/sendinfo.php?majic=" & strKey _
-            & "&callsign=" & StationInfo.Callsign & "&stationcode=" & StationInfo.StationCode _
-            & "&contact=" & StationInfo.ContactInfo _
-            & "&address=" & StationInfo.StreetAddress _
-            & "&mhlocator=" & StationInfo.MH_Locator _
-            & "&phg=" & StationInfo.PHG _
-            & "&frequency=" & StationInfo.Frequency _
+            & "&callsign=" & Uri.EscapeDataString(StationInfo.Callsign) & "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) _
+            & "&contact=" & Uri.EscapeDataString(StationInfo.ContactInfo) _
+            & "&address=" & Uri.EscapeDataString(StationInfo.StreetAddress) _
+            & "&mhlocator=" & Uri.EscapeDataString(StationInfo.MH_Locator) _
+            & "&phg=" & Uri.EscapeDataString(StationInfo.PHG) _
+            & "&frequency=" & Uri.EscapeDataString(StationInfo.Frequency) _
             & "&rmsrelay=" & MaJiC_RMSRelay _
-            & "&swversion=" & cThisApp.strTitle
+            & "&swversion=" & Uri.EscapeDataString(cThisApp.strTitle)
 
         If WebSend(f) Then
             ' blnAllowed follows only the result of this registration call.
@@ -415,7 +415,7 @@ Public Class xxxclsLogFile
         End If
 
         f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/remote_command.php?majic=" & strKey _
-            & "&stationcode=" & StationInfo.StationCode
+            & "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode)
 
         If WebSend(f) Then
             blnWebCommand = True
@@ -424,7 +424,7 @@ Public Class xxxclsLogFile
             ' case and spacing.
             s = InStr(strWebCommand, "OK : Command: SET ")
             If s > 0 Then
-                strRemainder = Mid(strWebCommand, s + Len("Command: SET "), Len(strWebCommand) - s - Len("Command: SET "))
+                strRemainder = Mid(strWebCommand, s + Len("OK : Command: SET "), Len(strWebCommand) - s - Len("Command: SET "))
                 l = InStr(strRemainder, ";")
                 ' Only the text before the first ';' found in the remainder is stored. With no ';'
                 ' there, RemoteCommand.strCommand keeps its previous value.
@@ -457,16 +457,16 @@ Public Class xxxclsLogFile
         StationInfo.ProfileName = "notthedefault"
         StationInfo.ProfileVersion = "20140615.1625"
 
-        f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/monitor_profile.php?stationcode=" & StationInfo.StationCode _
-            & "&profilename=" & StationInfo.ProfileName _
-            & "&profileversion=" & StationInfo.ProfileVersion
+        f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/monitor_profile.php?stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) _
+            & "&profilename=" & Uri.EscapeDataString(StationInfo.ProfileName) _
+            & "&profileversion=" & Uri.EscapeDataString(StationInfo.ProfileVersion)
 
         If WebSend(f) Then
             retval = True
             strProfileResponse = InternetStatus.strResponse
             s = InStr(strProfileResponse, "OK : Command: SET ")
             If s > 0 Then
-                strRemainder = Mid(strProfileResponse, s + Len("Command: SET "), Len(strProfileResponse) - s - Len("Command: SET "))
+                strRemainder = Mid(strProfileResponse, s + Len("OK : Command: SET "), Len(strProfileResponse) - s - Len("Command: SET "))
                 l = InStr(strRemainder, ";")
                 If l > 0 Then
                     strRemainder = Mid(strRemainder, 1, l - 1)

@@ -13,15 +13,25 @@ Public Class WebTests
         Assert.Contains("stationcode=TST01", strInfo)
         Assert.Contains("mhlocator=JO22NC", strInfo)
         Assert.Equal("OK : station info stored", InternetStatus.strRegisterStatus)
+
+        ' Each value reaches the web logger whole, whatever characters it holds.
+        Dim strAddress As String = StationInfo.StreetAddress
+        Try
+            StationInfo.StreetAddress = "Kerkstraat 2 #3 & 4+5"
+            OnUi(Sub() WebSendInfo())
+            Assert.Contains("address=Kerkstraat 2 #3 & 4+5", File.ReadAllLines(Path.Combine(strWebLogger, "stations", "TST01.txt")))
+        Finally
+            StationInfo.StreetAddress = strAddress
+        End Try
     End Sub
 
     <Fact>
     Public Sub Log_WritesTheDaysFileAndOneWebRecord_AndSaysSoWhenTheWebLoggerIsDown()
         Dim intBefore As Integer = WebRecords().Length
-        Assert.Matches("^Log:[-0-9 :]+ - W - Test : Test event reaches the logger\r?\n$", NewLog(Sub() Log("Test event reaches the logger", "Test", "W")))
+        Assert.Matches("^Log:[-0-9 :]+ - W - Test : Test event #1 & more reaches the logger\r?\n$", NewLog(Sub() Log("Test event #1 & more reaches the logger", "Test", "W")))
         Dim strNew() As String = WebRecords().Skip(intBefore).ToArray()
         Assert.Single(strNew)
-        Assert.Matches("^TST01\t[-0-9 :]+\tW\tTest event reaches the logger$", strNew(0))
+        Assert.Matches("^TST01\t[-0-9 :]+\tW\tTest event #1 & more reaches the logger$", strNew(0))
 
         Dim strHost As String = AppEnvironment.strHostWebLogger
         AppEnvironment.strHostWebLogger = "localhost:1"
@@ -56,8 +66,10 @@ Public Class WebTests
             Dim myForm As Form1 = Nothing
             OnUi(Sub() myForm = MainForm())
             File.WriteAllLines(strHeld, {"Station", "2.0"})
-            Assert.Contains(" - I - Program : Monitor profile check : OK : Profile needs update to Station version 2.0",
+            Assert.Contains(" - I - Program : Monitor profile check : OK : Profile needs update to Station version 2.0;",
                             NewLog(Sub() Raise(myForm, "CheckReloadProfileToolStripMenuItem_Click")))
+            ' What the reply holds after its marker, up to the ";", is kept as the remote command.
+            Assert.Equal(" to Station version 2.0", RemoteCommand.strCommand)
             File.WriteAllLines(strHeld, {"Station", "1.0"})
             Assert.Contains(" - I - Program : Monitor profile check : OK : Profile up to date",
                             NewLog(Sub() Raise(myForm, "CheckReloadProfileToolStripMenuItem_Click")))

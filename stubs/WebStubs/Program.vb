@@ -121,7 +121,7 @@ Module Program
                     If Not File.Exists(strProfileFile) Then Return "OK : No profile held for " & strStation
                     Dim strHeld() As String = File.ReadAllLines(strProfileFile)
                     If strHeld(0).Trim() = myQuery("profilename") And strHeld(1).Trim() = myQuery("profileversion") Then Return "OK : Profile up to date"
-                    Return "OK : Profile needs update to " & strHeld(0).Trim() & " version " & strHeld(1).Trim()
+                    Return "OK : Profile needs update to " & strHeld(0).Trim() & " version " & strHeld(1).Trim() & ";"
             End Select
         End SyncLock
     End Function
