@@ -175,7 +175,7 @@ Module Module1
     Public Sub check4update(Optional ByVal blnInteravtive As Boolean = False)
         Dim myUpdater As New clsUpdate
         myUpdater.AppPath = Windows.Forms.Application.ExecutablePath
-        myUpdater.DownloadURL = "http://www.velsavio.example/downloads"
+        myUpdater.DownloadURL = "https://www.velsavio.example/downloads"
         myUpdater.Interactive = blnInteravtive
         myUpdater.Process()
     End Sub

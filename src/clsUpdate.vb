@@ -292,6 +292,9 @@ Public Class clsUpdate
             objProc.StartInfo.WorkingDirectory = strWorkDir
             objProc.Start()
         Catch ex As Exception
+            c_blnSanityCheck = False
+            c_ErrorMessage = "Could not start process " + strProgramName + vbCrLf + _
+                "reason : " + ex.Message
         End Try
 
     End Sub
@@ -307,18 +310,18 @@ Public Class clsUpdate
             If c_AppInfo.ReleasedMinor > c_AppInfo.InstalledMinor Then
                 strResult = "Older, on Minor"
             ElseIf c_AppInfo.ReleasedMinor = c_AppInfo.InstalledMinor Then
-                If c_AppInfo.ReleasedRevision > c_AppInfo.InstalledRevision Then
-                    strResult = "Older, on Revision"
-                ElseIf c_AppInfo.ReleasedRevision = c_AppInfo.InstalledRevision Then
-                    If c_AppInfo.ReleasedBuild > c_AppInfo.InstalledBuild Then
-                        strResult = "Older, on Build"
-                    ElseIf c_AppInfo.ReleasedBuild = c_AppInfo.InstalledBuild Then
+                If c_AppInfo.ReleasedBuild > c_AppInfo.InstalledBuild Then
+                    strResult = "Older, on Build"
+                ElseIf c_AppInfo.ReleasedBuild = c_AppInfo.InstalledBuild Then
+                    If c_AppInfo.ReleasedRevision > c_AppInfo.InstalledRevision Then
+                        strResult = "Older, on Revision"
+                    ElseIf c_AppInfo.ReleasedRevision = c_AppInfo.InstalledRevision Then
                         strResult = "Equal"
                     Else
-                        strResult = "Newer, on Build"
+                        strResult = "Newer, on Revision"
                     End If
                 Else
-                    strResult = "Newer, on Revision"
+                    strResult = "Newer, on Build"
                 End If
             Else
                 strResult = "Newer, on Minor"
@@ -342,14 +345,16 @@ Public Class clsUpdate
             If c_AppInfo.ReleasedMinor > c_AppInfo.InstalledMinor Then
                 VersionCheck = False
             ElseIf c_AppInfo.ReleasedMinor = c_AppInfo.InstalledMinor Then
-                If c_AppInfo.ReleasedRevision > c_AppInfo.InstalledRevision Then
+                If c_AppInfo.ReleasedBuild > c_AppInfo.InstalledBuild Then
                     VersionCheck = False
-                ElseIf c_AppInfo.ReleasedRevision = c_AppInfo.InstalledRevision Then
-                    If c_AppInfo.ReleasedBuild > c_AppInfo.InstalledBuild Then
+                ElseIf c_AppInfo.ReleasedBuild = c_AppInfo.InstalledBuild Then
+                    If c_AppInfo.ReleasedRevision > c_AppInfo.InstalledRevision Then
                         VersionCheck = False
                     Else
                         VersionCheck = True
                     End If
+                Else
+                    VersionCheck = True
                 End If
             Else
                 VersionCheck = True
@@ -483,10 +488,6 @@ Public Class clsUpdate
     Public Sub Process()
         Dim strText As String
 
-        c_AppInfo.AppName = System.IO.Path.GetFileNameWithoutExtension(c_FullAppPath)
-        c_AppInfo.AppFolder = System.IO.Path.GetDirectoryName(c_FullAppPath)
-        c_AppInfo.InstallPath = c_AppInfo.AppFolder
-
         If Not c_blnSanityCheck Then Exit Sub
 
         If c_FullAppPath = "" Then
@@ -494,6 +495,10 @@ Public Class clsUpdate
             c_ErrorMessage = "AppPath not defined"
             Exit Sub
         End If
+
+        c_AppInfo.AppName = System.IO.Path.GetFileNameWithoutExtension(c_FullAppPath)
+        c_AppInfo.AppFolder = System.IO.Path.GetDirectoryName(c_FullAppPath)
+        c_AppInfo.InstallPath = c_AppInfo.AppFolder
 
         GetVersionFromExe()
         If Not c_blnSanityCheck Then Return
@@ -537,6 +542,7 @@ Public Class clsUpdate
             CopyURLToFile(c_strURL + "/installer.exe", c_FullInstallerPath, "10000") 'download setup file to local dir
             If Not c_blnSanityCheck Then
                 MsgBox("An error occurred: " + vbCrLf + c_ErrorMessage, MsgBoxStyle.OkOnly, "Manual check for update")
+                Exit Sub
             End If
             ExecuteAndReturn(c_FullInstallerPath, c_FullAppPath) 'Start updater program
             If Not c_blnSanityCheck Then
@@ -709,7 +715,7 @@ Public Class clsUpdate
         Dim strSection As String = "SETUP"
 
         Try
-            c_DefaultCheckInterval = ConfFile.GetString(strSection, "InstallPath", "1 week")
+            c_DefaultCheckInterval = ConfFile.GetString(strSection, "CheckInterval", "1 week")
             c_lngLastChecked = ConfFile.GetInteger(strSection, "LastChecked", 4711)
         Catch ex As Exception
             c_blnSanityCheck = False

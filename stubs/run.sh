@@ -18,14 +18,15 @@ mkdir -p "$STUBS_DATA"/{certs,mail/{tmp,new,cur},weblogger/{stations,commands,pr
 rm -rf "$STUBS_DATA/site" && cp -r "$top/stubs/site" "$STUBS_DATA/site"
 cp "$top/stubs/Installer/bin/Debug/net48/Installer.exe" "$STUBS_DATA/site/www.velsavio.example/downloads/installer.exe"
 
-# The web logger's certificate, for the host name localhost, signed by a CA that Mono trusts. Each CA
-# has its own subject: cert-sync drops a trusted CA of the same subject and does not add the new one.
+# The certificate of the web logger and the update site, for the host names localhost and
+# www.velsavio.example, signed by a CA that Mono trusts. Each CA has its own subject: cert-sync drops a
+# trusted CA of the same subject and does not add the new one.
 certs=$STUBS_DATA/certs
-if [ ! -f "$certs/server.pem" ]; then
+if ! grep -qs www.velsavio.example "$certs/ext.cnf"; then
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=Monitor stand-in CA $(date +%s.%N)" \
     -keyout "$certs/ca.key" -out "$certs/ca.pem" 2>/dev/null
   openssl req -newkey rsa:2048 -nodes -subj "/CN=localhost" -keyout "$certs/server.key" -out "$certs/server.csr" 2>/dev/null
-  printf 'subjectAltName=DNS:localhost\nextendedKeyUsage=serverAuth\n' > "$certs/ext.cnf"
+  printf 'subjectAltName=DNS:localhost,DNS:www.velsavio.example\nextendedKeyUsage=serverAuth\n' > "$certs/ext.cnf"
   openssl x509 -req -in "$certs/server.csr" -CA "$certs/ca.pem" -CAkey "$certs/ca.key" -CAcreateserial \
     -days 3650 -extfile "$certs/ext.cnf" -out "$certs/server.pem" 2>/dev/null
 fi

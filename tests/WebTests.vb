@@ -80,29 +80,44 @@ Public Class WebTests
     End Sub
 
     <Fact>
-    Public Sub CheckForUpdate_StartsTheInstallerOnlyForANewerVersion()
+    Public Sub CheckForUpdate_StartsTheInstallerOnlyForANewerVersion_AndNotAfterAFailedDownload()
         Dim strInfo As String = Path.Combine(StubsData, "site", "www.velsavio.example", "downloads", "update_info3.txt")
+        Dim strInstaller As String = Path.Combine(StubsData, "site", "www.velsavio.example", "downloads", "installer.exe")
         Dim strRecord As String = Path.Combine(StubsData, "installer.txt")
         Dim strShipped As String = File.ReadAllText(strInfo)
         ' The running program is the test runner: the update site offers a version of it.
         Dim strProgram As String = Application.ExecutablePath
         Dim myVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(strProgram)
-        Dim offer = Sub(intMajor As Integer) File.WriteAllLines(strInfo, {
+        Dim offer = Sub(intMajor As Integer, intBuild As Integer, intRevision As Integer) File.WriteAllLines(strInfo, {
             "[Application_" & Path.GetFileNameWithoutExtension(strProgram) & "]", "Name=Test", "InstallFile=installer.exe",
-            "Available_Version=" & intMajor & "." & myVersion.ProductMinorPart & "." & myVersion.ProductBuildPart & "." & myVersion.ProductPrivatePart})
+            "Available_Version=" & intMajor & "." & myVersion.ProductMinorPart & "." & intBuild & "." & intRevision})
         File.Delete(strRecord)
         Try
             Dim myForm As Form1 = Nothing
             OnUi(Sub() myForm = MainForm())
-            offer(myVersion.ProductMajorPart)
-            Assert.Equal({Path.GetFileNameWithoutExtension(strProgram) & ", manual check for update: No update available"},
-                         Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick()))
-            offer(myVersion.ProductMajorPart + 1)
+            ' The build outranks the revision: a lower build with a higher revision is older.
+            For Each intOffer() As Integer In {({0, 0, 0}), ({0, -1, 1})}
+                offer(myVersion.ProductMajorPart + intOffer(0), myVersion.ProductBuildPart + intOffer(1), myVersion.ProductPrivatePart + intOffer(2))
+                Assert.Equal({Path.GetFileNameWithoutExtension(strProgram) & ", manual check for update: No update available"},
+                             Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick()))
+            Next
+            offer(myVersion.ProductMajorPart + 1, myVersion.ProductBuildPart, myVersion.ProductPrivatePart)
             Assert.Empty(Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick()))
             Assert.True(WaitFor(Function() File.Exists(strRecord)))
             Assert.EndsWith(" " & strProgram, Assert.Single(File.ReadAllLines(strRecord)))
+            ' The installer comes over HTTPS.
+            Assert.Contains("200 https://www.velsavio.example/downloads/installer.exe", File.ReadAllText(Path.Combine(StubsData, "webstubs.log")))
+
+            ' A failed download is reported, and no installer is started.
+            File.Move(strInstaller, strInstaller & ".away")
+            File.Delete(strRecord)
+            Assert.StartsWith("Manual check for update: An error occurred: " & vbCrLf & "Error accessing https://www.velsavio.example/downloads/installer.exe",
+                              Assert.Single(Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick())))
+            Threading.Thread.Sleep(1000)
+            Assert.False(File.Exists(strRecord))
         Finally
             File.WriteAllText(strInfo, strShipped)
+            If File.Exists(strInstaller & ".away") Then File.Move(strInstaller & ".away", strInstaller)
         End Try
     End Sub
 

@@ -4,8 +4,9 @@
 '   logdata.txt (one log record a line), stations/CODE.txt (the station info last sent),
 '   commands/CODE.txt (a command queued for the station, handed out once) and
 '   profiles/CODE.txt (the profile name and version, one a line, that the station should run);
-' - the update site and the internet check, reached as an http_proxy: a request for http://host/path
-'   is answered with the file DATA/site/host/path (index.html for a folder).
+' - the update site and the internet check, reached as an http_proxy: a request for http://host/path,
+'   or for https://host/path through CONNECT and TLS with the same certificate as the web logger, is
+'   answered with the file DATA/site/host/path (index.html for a folder).
 ' Usage: WebStubs DATA HTTPS_PORT CERT.pem KEY.pem PROXY_PORT
 Imports System.IO
 Imports System.Net
@@ -26,33 +27,42 @@ Module Program
         myLogger.Start()
         myProxy.Start()
         Console.WriteLine("web logger on https port " & args(1) & ", update site proxy on port " & args(4))
-        Threading.Tasks.Task.Run(Sub() Serve(myLogger, myCertificate))
-        Serve(myProxy, Nothing)
+        Threading.Tasks.Task.Run(Sub() Serve(myLogger, myCertificate, True))
+        Serve(myProxy, myCertificate, False)
     End Sub
 
-    Private Sub Serve(ByVal myListener As TcpListener, ByVal myCertificate As X509Certificate2)
+    Private Sub Serve(ByVal myListener As TcpListener, ByVal myCertificate As X509Certificate2, ByVal blnLogger As Boolean)
         Do
             Dim myClient As TcpClient = myListener.AcceptTcpClient()
-            Threading.Tasks.Task.Run(Sub() Answer(myClient, myCertificate))
+            Threading.Tasks.Task.Run(Sub() Answer(myClient, myCertificate, blnLogger))
         Loop
     End Sub
 
-    ' Reads one GET request and answers it: over TLS as the web logger, else as the update site.
-    Private Sub Answer(ByVal myClient As TcpClient, ByVal myCertificate As X509Certificate2)
+    ' Reads one GET request and answers it: over TLS as the web logger, else as the update site,
+    ' over TLS after a CONNECT.
+    Private Sub Answer(ByVal myClient As TcpClient, ByVal myCertificate As X509Certificate2, ByVal blnLogger As Boolean)
         Using myClient
             Try
                 Dim myStream As Stream = myClient.GetStream()
-                If myCertificate IsNot Nothing Then
+                Dim strRequest As String = If(blnLogger, "", ReadHeader(myStream))
+                Dim strHost As String = ""
+                If strRequest.StartsWith("CONNECT ") Then
+                    strHost = strRequest.Split(" "c)(1).Split(":"c)(0)
+                    Dim bytReady() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+                    myStream.Write(bytReady, 0, bytReady.Length)
+                End If
+                If blnLogger OrElse strHost <> "" Then
                     Dim mySsl As New SslStream(myStream)
                     mySsl.AuthenticateAsServer(myCertificate)
                     myStream = mySsl
+                    strRequest = ReadHeader(myStream)
                 End If
-                Dim strRequest As String = ReadHeader(myStream)
                 If strRequest = "" Then Return ' a probe that sent nothing
                 Dim strTarget As String = strRequest.Split(" "c)(1)
+                If strHost <> "" Then strTarget = "https://" & strHost & strTarget
                 Dim intStatus As Integer = 200
                 Dim bytBody() As Byte
-                If myCertificate IsNot Nothing Then
+                If blnLogger Then
                     bytBody = Encoding.UTF8.GetBytes(WebLogger(New Uri("https://localhost" & strTarget), intStatus))
                 Else
                     bytBody = SiteFile(New Uri(strTarget), intStatus)
