@@ -46,8 +46,8 @@ Module mod_cli
     End Function
 
     ''' <summary>
-    ''' Needs at least two tokens, since strCLI(1) is always read. Returns False only when an ADD
-    ''' key is missing.
+    ''' Needs at least two tokens, since strCLI(1) is always read. Returns False only when a SET or
+    ''' ADD key is missing or an ADD number is not numeric.
     ''' </summary>
     Function cli_monitor(ByVal strCLI() As String, ByVal intLineNumber As Integer) As Boolean
         ' ---------------------------------------------------------------------------------------------------------------- -
@@ -90,7 +90,9 @@ Module mod_cli
             ' Positional: token 2 must hold NAME= and token 3 VERSION=.
             Case "SET"
                 strProfileName = getValue(strCLI(2), "NAME")
+                If Not blnCLI_Valid Then Return False
                 strProfileVersion = getValue(strCLI(3), "VERSION")
+                If Not blnCLI_Valid Then Return False
                 myPerformance.ProfileName = strProfileName ' conformance with map
                 myPerformance.ProfileVersion = strProfileVersion ' conformance with map
 
@@ -104,7 +106,7 @@ Module mod_cli
                 strType = strCLI(2)
                 strResult = (getValue(strCLI(3), "NAME"))
                 ' Every key check returns before define_monitor, so a bad field registers no
-                ' partial monitor.
+                ' partial monitor. WARNING, ERROR, INTERVAL and REPEATCOUNT must be numbers.
                 If Not blnCLI_Valid Then
                     MsgBox(strResult, _
                            MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, cThisApp.strTitle)
@@ -122,19 +124,16 @@ Module mod_cli
                 End If
 
                 strResult = (getValue(strCLI(5), "WARNING"))
-                If Not blnCLI_Valid Then
+                If Not blnCLI_Valid OrElse Not IsNumeric(strResult) Then
                     MsgBox(strResult, _
                            MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, cThisApp.strTitle)
                     Return False
                 Else
-                    ' Implicit conversion under Option Strict Off; a non-numeric value throws
-                    ' InvalidCastException, not a message box. The same holds for ERROR, INTERVAL
-                    ' and REPEATCOUNT.
                     intWarning = strResult
                 End If
 
                 strResult = (getValue(strCLI(6), "ERROR"))
-                If Not blnCLI_Valid Then
+                If Not blnCLI_Valid OrElse Not IsNumeric(strResult) Then
                     MsgBox(strResult, _
                            MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, cThisApp.strTitle)
                     Return False
@@ -142,7 +141,7 @@ Module mod_cli
                     intError = strResult
                 End If
                 strResult = (getValue(strCLI(7), "INTERVAL"))
-                If Not blnCLI_Valid Then
+                If Not blnCLI_Valid OrElse Not IsNumeric(strResult) Then
                     MsgBox(strResult, _
                            MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, cThisApp.strTitle)
                     Return False
@@ -150,7 +149,7 @@ Module mod_cli
                     intTimer = strResult
                 End If
                 strResult = (getValue(strCLI(8), "REPEATCOUNT"))
-                If Not blnCLI_Valid Then
+                If Not blnCLI_Valid OrElse Not IsNumeric(strResult) Then
                     MsgBox(strResult, _
                            MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, cThisApp.strTitle)
                     Return False

@@ -60,12 +60,13 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub ReadParams_DefinesTheProfile_SkipsAnAddLineThatLacksAKey_AndKeepsTheMonitorsWithoutAFile()
+    Public Sub ReadParams_DefinesTheProfile_SkipsAnAddLineThatLacksAKeyOrANumber_AndKeepsTheMonitorsWithoutAFile()
         Try
             File.WriteAllLines(ProfilePath(), {"MONITOR STOP", "MONITOR CLEAR", "MONITOR SET NAME=Test%profile VERSION=2.5",
                 "MONITOR ADD MEM NAME=Memory INSTANCE= WARNING=500 ERROR=200 INTERVAL=1 REPEATCOUNT=1",
                 "MONITOR ADD DISK_FREEMB NAME=Disk INSTANCE=/ ERROR=100 INTERVAL=1 REPEATCOUNT=1",
                 "MONITOR ADD PING NAME=Ping INSTANCE=localhost WARNING=-1 ERROR=1 INTERVAL=5 REPEATCOUNT=2",
+                "MONITOR ADD PING NAME=Ping2 INSTANCE=localhost WARNING=-1 ERROR=one INTERVAL=5 REPEATCOUNT=2",
                 "MONITOR START"})
             Dim strTexts As List(Of String) = Answering(Sub()
                                                             MainForm()
@@ -76,9 +77,11 @@ Public Class SettingsTests
             Assert.Equal("2.5", myPerformance.ProfileVersion)
             Assert.Equal("MONITOR ADD MEM NAME=Memory INSTANCE= WARNING=500 ERROR=200 INTERVAL=1 REPEATCOUNT=1", myPerformance.get_monitor_CLI(1))
             Assert.Equal("MONITOR ADD PING NAME=Ping INSTANCE=localhost WARNING=-1 ERROR=1 INTERVAL=5 REPEATCOUNT=2", myPerformance.get_monitor_CLI(2))
-            Assert.Equal(2, strTexts.Count)
+            Assert.Equal(4, strTexts.Count)
             Assert.EndsWith("Invalid command line option : ERROR=100, expected WARNING=<value>", strTexts(0))
             Assert.EndsWith(" line 5", strTexts(1))
+            Assert.Equal(cThisApp.strTitle & ": one", strTexts(2))
+            Assert.EndsWith(" line 7", strTexts(3))
 
             File.Delete(ProfilePath())
             Assert.Contains("monitor_parameters.txt not found", NewLog(Sub() read_params()))
