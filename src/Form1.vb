@@ -300,9 +300,9 @@ Public Class Form1
 
     Private Sub OpenSettingsFolderToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenSettingsFolderToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start("explorer.exe", cThisApp.strLogfileFolder)
+            System.Diagnostics.Process.Start("explorer.exe", cThisApp.strSettingsFolder)
         Catch ex As Exception
-            MsgBox("Can not open the logfile folder : " & cThisApp.strLogfileFolder & ControlChars.CrLf &
+            MsgBox("Can not open the settings folder : " & cThisApp.strSettingsFolder & ControlChars.CrLf &
                 ex.Message, MsgBoxStyle.Critical, cThisApp.strTitle & " , Error")
         End Try
     End Sub

@@ -50,6 +50,7 @@ Module Module1
             Catch exc As Exception
                 ' Got an exception -- assume it didn't exist.
             End Try
+            rkRunKey.Close()
         End If
     End Sub
 

@@ -907,10 +907,10 @@ Public Class clsOS_Performance
   Public Function UnixSeconds() As Long
 
     Dim dtNow As Date
-    dtNow = Date.Now
+    dtNow = Date.UtcNow
 
-    ' Counts seconds since 1970 on the local clock. In this class only differences between two of
-    ' these values are used.
+    ' Counts seconds since 1970 in UTC, so a daylight-saving or time zone change between two of
+    ' these values does not shift their difference. In this class only such differences are used.
     UnixSeconds = DateDiff(DateInterval.Second, New System.DateTime(1970, 1, 1, 0, 0, 0, 0), dtNow)
 
   End Function
