@@ -96,8 +96,8 @@ Public Class WebTests
             Dim myForm As Form1 = Nothing
             OnUi(Sub() myForm = MainForm())
             ' The build outranks the revision: a lower build with a higher revision is older.
-            For Each intOffer() As Integer In {({0, 0, 0}), ({0, -1, 1})}
-                offer(myVersion.ProductMajorPart + intOffer(0), myVersion.ProductBuildPart + intOffer(1), myVersion.ProductPrivatePart + intOffer(2))
+            For Each intOffer() As Integer In {({0, 0}), ({-1, 1})}
+                offer(myVersion.ProductMajorPart, myVersion.ProductBuildPart + intOffer(0), myVersion.ProductPrivatePart + intOffer(1))
                 Assert.Equal({Path.GetFileNameWithoutExtension(strProgram) & ", manual check for update: No update available"},
                              Answering(Sub() myForm.CheckForUpdateToolStripMenuItem.PerformClick()))
             Next
