@@ -71,8 +71,8 @@ Module ModLogging
 
         Dim blnCreateNewFileAndAddHeading As Boolean = False
         Dim blnWebLogged As Boolean
-        Dim strRevision As String
-        Dim strLabel As String
+        Dim strHeading As String
+        Dim strLogText As String
         Dim strWebLogging As String
         Dim sw As System.IO.StreamWriter
 
@@ -115,28 +115,28 @@ Module ModLogging
             blnCreateNewFileAndAddHeading = True
         End If
 
-        strLabel = "Log:" & TimeStamp() & " - " & strSeverity & " - " & strOrigin & " : " & _
+        strLogText = "Log:" & TimeStamp() & " - " & strSeverity & " - " & strOrigin & " : " & _
                 strEventText
 
         If blnCreateNewFileAndAddHeading = True Then
-            strRevision = "###########################################################################" & _
+            strHeading = "###########################################################################" & _
                           vbCrLf & "# logfile of app " & cThisApp.strTitle & _
                           vbCrLf & "# logfile started at " & TimeStamp() & _
                           vbCrLf & "###########################################################################"
-            strLabel = strRevision & vbCrLf & strLabel
+            strLogText = strHeading & vbCrLf & strLogText
             Call purge_old_logfiles()
         End If
 
         If Not blnWebLogged Then
             ' addition of failed weblogging message
-            strLabel = strLabel & vbCrLf & strWebLogging
+            strLogText = strLogText & vbCrLf & strWebLogging
         End If
 
         ' voeg buffer toe indien aanwezig
         If strLogBuffer <> "" Then
             ' Buffered text from an earlier failed write goes before the current entry, so the
             ' entries stay in time order in the file.
-            strLabel = "# buffered text>>>" & vbCrLf & strLogBuffer & vbCrLf & "# <<<buffered text" & vbCrLf & strLabel
+            strLogText = "# buffered text>>>" & vbCrLf & strLogBuffer & vbCrLf & "# <<<buffered text" & vbCrLf & strLogText
             strLogBuffer = ""
         End If
 
@@ -144,14 +144,14 @@ Module ModLogging
         ' in try / catch block , when fails simply buffer text
         Try
             sw = New System.IO.StreamWriter(cThisApp.strLogfileName, True)
-            sw.WriteLine(strLabel)
+            sw.WriteLine(strLogText)
             sw.Flush()
             sw.Close()
         Catch ex As Exception
             Debug.Print("Exception is : " & ex.ToString)
             ' The buffer was emptied above, so after a failure it holds just this entry, including
             ' any earlier buffered text already wrapped into it.
-            strLogBuffer = strLogBuffer & strLabel
+            strLogBuffer = strLogBuffer & strLogText
         End Try
 
     End Sub
@@ -179,10 +179,9 @@ Module ModLogging
 #If DEBUG Then
         Dim strDebug As String = ""
 #End If
-        Dim strCurrentLine() As String
-        Dim strC As String
+        Dim strFields() As String
 
-        Dim strArray As String = ""
+        Dim strURL As String = ""
         Dim strDestination As String
         Dim strCreDate As String
         Dim strPW As String = "YOUR_WEBLOGGER_PASSWORD"
@@ -193,22 +192,19 @@ Module ModLogging
         Dim blnResult As Boolean = True
 
 
-        'set command to local variable
-        strC = strCommand
-
         'if first character is a quotation mark then remove it
-        If Left(strC, 1) = Chr(34) Then strC = Mid(strC, 2, Len(strC) - 1)
+        If Left(strCommand, 1) = Chr(34) Then strCommand = Mid(strCommand, 2, Len(strCommand) - 1)
 
         'if last character is a quotation mark then remove it
-        If Right(strC, 1) = Chr(34) Then strC = Mid(strC, 1, Len(strC) - 1)
+        If Right(strCommand, 1) = Chr(34) Then strCommand = Mid(strCommand, 1, Len(strCommand) - 1)
 
         'split command in part and obtain location code and status code
-        strCurrentLine = strC.Split(CChar("|"))
+        strFields = strCommand.Split(CChar("|"))
 
-        strDestination = Trim(strCurrentLine(0))
-        strLocation = Trim(strCurrentLine(1))
-        strStatus = Trim(String.Join("|", strCurrentLine, 2, strCurrentLine.Length - 3))
-        strSeverity = Trim(strCurrentLine(strCurrentLine.Length - 1))
+        strDestination = Trim(strFields(0))
+        strLocation = Trim(strFields(1))
+        strStatus = Trim(String.Join("|", strFields, 2, strFields.Length - 3))
+        strSeverity = Trim(strFields(strFields.Length - 1))
 
 #If DEBUG Then
         strDebug = strDebug & "Using these arguments" & vbCrLf & _
@@ -230,7 +226,7 @@ Module ModLogging
         'set variables with current date-time and date stamp
         strCreDate = Format(System.DateTime.Now, "yyyy-MM-dd HH:mm:ss")
 
-        strArray = cThisApp.webProtocol & strDestination & "/" & AppEnvironment.strWebLoggerPath & _
+        strURL = cThisApp.webProtocol & strDestination & "/" & AppEnvironment.strWebLoggerPath & _
                    "/logdata.php?majic=" & strPW & _
                     "&stationcode=" & Uri.EscapeDataString(strLocation) & _
                     "&datetime=" & Uri.EscapeDataString(strCreDate) & _
@@ -238,7 +234,7 @@ Module ModLogging
                     "&severity=" & Uri.EscapeDataString(strSeverity) & "&UTC_Offset=" & UTC_Offset_seconds()
 
         'stuur de webcommand
-        If WebSend(strArray) Then
+        If WebSend(strURL) Then
             blnResult = True
         Else
             blnResult = False
@@ -255,13 +251,13 @@ Module ModLogging
     ''' </summary>
     Public Function WebSendInfo() As Boolean
         Dim intIsRMSRelay As Integer
-        Dim strArray As String = ""
+        Dim strURL As String = ""
         Dim strPW As String = "YOUR_WEBLOGGER_PASSWORD"
         Dim blnResult As Boolean = True
 
         intIsRMSRelay = 0
         If StationInfo.IsRMSRelay Then intIsRMSRelay = 1
-        strArray = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
+        strURL = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
                    "/sendinfo.php?majic=" & strPW & _
                     "&callsign=" & Uri.EscapeDataString(StationInfo.Callsign) & _
                     "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) & _
@@ -275,7 +271,7 @@ Module ModLogging
                     "&utc_offset=" & UTC_Offset_seconds()
 
 
-        If WebSend(strArray) Then
+        If WebSend(strURL) Then
             InternetStatus.blnAllowed = True
             blnResult = True
         Else
@@ -374,7 +370,7 @@ Module ModLogging
         '
 
         Dim i, j As Integer
-        Dim changed_etat As Boolean
+        Dim blnMonitorChanged As Boolean
         Dim strE As String = ""
         Dim strW As String = ""
         Dim strI As String = ""
@@ -388,14 +384,14 @@ Module ModLogging
         ' a change for it.
         For i = 1 To j
 
-            changed_etat = myPerformance.monitor_statechanged(i)
+            blnMonitorChanged = myPerformance.monitor_statechanged(i)
 
             Select Case myPerformance(i)
                 Case VeryGood
                     ' no action needed
                 Case Good
                     If blnStateChanged Then
-                        If changed_etat Then
+                        If blnMonitorChanged Then
                             strI = strI & " " & myPerformance.get_monitor_status_text(i)
                         End If
                     Else
@@ -403,7 +399,7 @@ Module ModLogging
                     End If
                 Case Weak
                     If blnStateChanged Then
-                        If changed_etat Then
+                        If blnMonitorChanged Then
                             strW = strW & " " & myPerformance.get_monitor_status_text(i)
                         End If
                     Else
@@ -411,7 +407,7 @@ Module ModLogging
                     End If
                 Case Bad
                     If blnStateChanged Then
-                        If changed_etat Then
+                        If blnMonitorChanged Then
                             strE = strE & " " & myPerformance.get_monitor_status_text(i)
                         End If
                     Else
@@ -461,7 +457,7 @@ Module ModLogging
     ''' </summary>
     Function WebCommand() As Boolean
 
-        Dim strArray As String = ""
+        Dim strURL As String = ""
         Dim strPW As String = "YOUR_WEBLOGGER_PASSWORD"
         Dim strResponse As String
         Dim blnResult As Boolean = True
@@ -471,11 +467,11 @@ Module ModLogging
 
         If cThisApp.blnSendToWeblogger = False Then Return blnResult
 
-        strArray = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
+        strURL = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
                    "/remote_command.php?majic=" & strPW & _
                     "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode)
 
-        If WebSend(strArray) Then
+        If WebSend(strURL) Then
 
             blnResult = True
             strResponse = InternetStatus.strResponse
@@ -521,7 +517,7 @@ Module ModLogging
     Function MonitorProfileCheck() As Boolean
 
         Dim blnResult As Boolean = True
-        Dim strArray As String = ""
+        Dim strURL As String = ""
         Dim strPW As String = "YOUR_WEBLOGGER_PASSWORD"
         Dim strResponse As String
         Dim intStartSequence As Integer
@@ -535,13 +531,13 @@ Module ModLogging
         StationInfo.ProfileName = myPerformance.ProfileName
         StationInfo.ProfileVersion = myPerformance.ProfileVersion
 
-        strArray = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
+        strURL = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & _
                     "/monitor_profile.php?" & _
                     "stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) & _
                     "&profilename=" & Uri.EscapeDataString(StationInfo.ProfileName) & _
                     "&profileversion=" & Uri.EscapeDataString(StationInfo.ProfileVersion)
 
-        If WebSend(strArray) Then
+        If WebSend(strURL) Then
 
             blnResult = True
             strResponse = InternetStatus.strResponse

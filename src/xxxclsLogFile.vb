@@ -145,57 +145,54 @@ Public Class xxxclsLogFile
     End Function
 
     Public Function WebLogger(ByVal strCommand As String) As Boolean
-        Dim strResponse As String = ""
-        Dim strStationCode As String
-        Dim strCommandDateTime As String
-        Dim strCommandStatus As String
-        Dim strCommandSeverity As String
+        Dim strDebug As String = ""
+        Dim strDestination As String
+        Dim strSeverity As String
+        Dim strLocation As String
+        Dim strStatus As String
         Dim strDateTime As String
         Dim strKey As String = "YOUR_WEBLOGGER_KEY"
-        Dim f As String = ""
-        Dim pstr() As String
+        Dim strURL As String = ""
+        Dim strFields() As String
         Dim webloggeroutput As Boolean = True
-        Dim str As String
-
-        str = strCommand
 
         ' Strips one double quote from each end, so "h|S|text|I" wrapped in quotes becomes
         ' h|S|text|I.
-        If Left(str, 1) = """" Then
-            str = Mid(str, 2, Len(str) - 1)
+        If Left(strCommand, 1) = """" Then
+            strCommand = Mid(strCommand, 2, Len(strCommand) - 1)
         End If
-        If Right(str, 1) = """" Then
-            str = Mid(str, 1, Len(str) - 1)
+        If Right(strCommand, 1) = """" Then
+            strCommand = Mid(strCommand, 1, Len(strCommand) - 1)
         End If
         ' Fields are read by position: 0 is the host, 1 the station code, the last the severity and
-        ' all between them the event text, whatever the variable names say. Fewer than three fields
-        ' raise an exception, which is not caught here.
-        pstr = str.Split("|"c)
+        ' all between them the event text. Fewer than three fields raise an exception, which is not
+        ' caught here.
+        strFields = strCommand.Split("|"c)
 
-        strStationCode = Trim(pstr(0))
-        strCommandStatus = Trim(pstr(1))
-        strCommandSeverity = Trim(String.Join("|", pstr, 2, pstr.Length - 3))
-        strCommandDateTime = Trim(pstr(pstr.Length - 1))
+        strDestination = Trim(strFields(0))
+        strLocation = Trim(strFields(1))
+        strStatus = Trim(String.Join("|", strFields, 2, strFields.Length - 3))
+        strSeverity = Trim(strFields(strFields.Length - 1))
 
-        strResponse = strResponse & "Using these arguments" & vbNewLine _
-                    & "  Server        --> " & strStationCode & vbNewLine _
-                    & "  Location      --> " & strCommandStatus & vbNewLine _
-                    & "  Status        --> " & strCommandSeverity & vbNewLine _
-                    & "  Severity      --> " & strCommandDateTime & vbNewLine
+        strDebug = strDebug & "Using these arguments" & vbNewLine _
+                    & "  Server        --> " & strDestination & vbNewLine _
+                    & "  Location      --> " & strLocation & vbNewLine _
+                    & "  Status        --> " & strStatus & vbNewLine _
+                    & "  Severity      --> " & strSeverity & vbNewLine
 
         ' Only a severity of I, W or E is sent. Any other value skips the request, and the
         ' function still returns True.
-        Select Case strCommandDateTime
+        Select Case strSeverity
             Case "I", "W", "E"
                 strDateTime = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
-                f = cThisApp.webProtocol & strStationCode & "/" _
+                strURL = cThisApp.webProtocol & strDestination & "/" _
                     & AppEnvironment.strWebLoggerPath & "/logdata.php?majic=" & strKey _
-                    & "&stationcode=" & Uri.EscapeDataString(strCommandStatus) _
+                    & "&stationcode=" & Uri.EscapeDataString(strLocation) _
                     & "&datetime=" & Uri.EscapeDataString(strDateTime) _
-                    & "&status=" & Uri.EscapeDataString(strCommandSeverity) _
-                    & "&severity=" & Uri.EscapeDataString(strCommandDateTime)
+                    & "&status=" & Uri.EscapeDataString(strStatus) _
+                    & "&severity=" & Uri.EscapeDataString(strSeverity)
 
-                If WebSend(f) Then
+                If WebSend(strURL) Then
                     webloggeroutput = True
                 Else
                     webloggeroutput = False
@@ -209,28 +206,28 @@ Public Class xxxclsLogFile
     End Function
 
     Public Function WebSendInfo() As Boolean
-        Dim f As String = ""
+        Dim strURL As String = ""
         Dim strKey As String = "YOUR_WEBLOGGER_KEY"
         Dim webinfo As Boolean = True
-        Dim MaJiC_RMSRelay As Integer
+        Dim intIsRMSRelay As Integer
 
-        MaJiC_RMSRelay = 0
+        intIsRMSRelay = 0
         ' Sent as 1 or 0 in the rmsrelay parameter.
         If StationInfo.IsRMSRelay = True Then
-            MaJiC_RMSRelay = 1
+            intIsRMSRelay = 1
         End If
 
-        f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/sendinfo.php?majic=" & strKey _
+        strURL = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/sendinfo.php?majic=" & strKey _
             & "&callsign=" & Uri.EscapeDataString(StationInfo.Callsign) & "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) _
             & "&contact=" & Uri.EscapeDataString(StationInfo.ContactInfo) _
             & "&address=" & Uri.EscapeDataString(StationInfo.StreetAddress) _
             & "&mhlocator=" & Uri.EscapeDataString(StationInfo.MH_Locator) _
             & "&phg=" & Uri.EscapeDataString(StationInfo.PHG) _
             & "&frequency=" & Uri.EscapeDataString(StationInfo.Frequency) _
-            & "&rmsrelay=" & MaJiC_RMSRelay _
+            & "&rmsrelay=" & intIsRMSRelay _
             & "&swversion=" & Uri.EscapeDataString(cThisApp.strTitle)
 
-        If WebSend(f) Then
+        If WebSend(strURL) Then
             ' blnAllowed follows only the result of this registration call.
             InternetStatus.blnAllowed = True
             webinfo = True
@@ -311,14 +308,14 @@ Public Class xxxclsLogFile
         Dim intMaxCount As Integer
         Dim i As Integer
 
-        Dim initstatemsg As String = ""
-        Dim statechangermsg As String
+        Dim errormsg As String = ""
+        Dim infomsg As String
         Dim severity As String
-        Dim statewarningmsg As String = ""
+        Dim warningmsg As String = ""
 
-        Dim blnSomeStateSourceMet As Boolean
+        Dim blnMonitorChanged As Boolean
 
-        statechangermsg = ""
+        infomsg = ""
         severity = "I"
 
         intMaxCount = myPerformance.monitor_count
@@ -326,7 +323,7 @@ Public Class xxxclsLogFile
             ' Monitors are numbered from 1 to monitor_count.
             For i = 1 To intMaxCount
 
-                blnSomeStateSourceMet = myPerformance.monitor_statechanged(i)
+                blnMonitorChanged = myPerformance.monitor_statechanged(i)
 
                 Select Case myPerformance(i)
                     Case StateManager.StateMachine.SM_STATE_NORMAL       'state normal
@@ -335,27 +332,27 @@ Public Class xxxclsLogFile
                         ' With blnStateChanged set, only monitors whose state changed are
                         ' reported. Otherwise every monitor not in the normal state is reported.
                         If blnStateChanged Then
-                            If blnSomeStateSourceMet Then
-                                statechangermsg = statechangermsg & " " & myPerformance.get_monitor_status_text(i)
+                            If blnMonitorChanged Then
+                                infomsg = infomsg & " " & myPerformance.get_monitor_status_text(i)
                             End If
                         Else
-                            statechangermsg = statechangermsg & " " & myPerformance.get_monitor_status_text(i)
+                            infomsg = infomsg & " " & myPerformance.get_monitor_status_text(i)
                         End If
                     Case StateManager.StateMachine.SM_STATE_WARNING     'state warning
                         If blnStateChanged Then
-                            If blnSomeStateSourceMet Then
-                                statewarningmsg = statewarningmsg & " " & myPerformance.get_monitor_status_text(i)
+                            If blnMonitorChanged Then
+                                warningmsg = warningmsg & " " & myPerformance.get_monitor_status_text(i)
                             End If
                         Else
-                            statewarningmsg = statewarningmsg & " " & myPerformance.get_monitor_status_text(i)
+                            warningmsg = warningmsg & " " & myPerformance.get_monitor_status_text(i)
                         End If
                     Case StateManager.StateMachine.SM_STATE_ERROR     'state error
                         If blnStateChanged Then
-                            If blnSomeStateSourceMet Then
-                                initstatemsg = initstatemsg & " " & myPerformance.get_monitor_status_text(i)
+                            If blnMonitorChanged Then
+                                errormsg = errormsg & " " & myPerformance.get_monitor_status_text(i)
                             End If
                         Else
-                            initstatemsg = initstatemsg & " " & myPerformance.get_monitor_status_text(i)
+                            errormsg = errormsg & " " & myPerformance.get_monitor_status_text(i)
                         End If
                 End Select
             Next
@@ -372,27 +369,27 @@ Public Class xxxclsLogFile
 
             ' Up to three entries are logged per call: errors first, then warnings, then
             ' informational.
-            If initstatemsg <> "" Then
+            If errormsg <> "" Then
                 If blnStateChanged Then
-                    ModLogging.Log("OS State Change " & initstatemsg, "Program", "E")
+                    ModLogging.Log("OS State Change " & errormsg, "Program", "E")
                 Else
-                    ModLogging.Log("OS Monitor " & initstatemsg, "Program", "E")
+                    ModLogging.Log("OS Monitor " & errormsg, "Program", "E")
                 End If
             End If
 
-            If statewarningmsg <> "" Then
+            If warningmsg <> "" Then
                 If blnStateChanged Then
-                    ModLogging.Log("OS State Change " & statewarningmsg, "Program", "W")
+                    ModLogging.Log("OS State Change " & warningmsg, "Program", "W")
                 Else
-                    ModLogging.Log("OS Monitor " & statewarningmsg, "Program", "W")
+                    ModLogging.Log("OS Monitor " & warningmsg, "Program", "W")
                 End If
             End If
 
-            If statechangermsg <> "" Then
+            If infomsg <> "" Then
                 If blnStateChanged Then
-                    ModLogging.Log("OS State Change " & statechangermsg, "Program", "I")
+                    ModLogging.Log("OS State Change " & infomsg, "Program", "I")
                 Else
-                    ModLogging.Log("OS Monitor " & statechangermsg, "Program", "I")
+                    ModLogging.Log("OS Monitor " & infomsg, "Program", "I")
                 End If
             End If
         End If
@@ -400,12 +397,12 @@ Public Class xxxclsLogFile
     End Sub
 
     Public Function WebCommand() As Boolean
-        Dim f As String = ""
+        Dim strURL As String = ""
         Dim strKey As String = "YOUR_WEBLOGGER_KEY"
         Dim strWebCommand As String
         Dim blnWebCommand As Boolean = True
-        Dim s As Integer
-        Dim l As Integer
+        Dim intStartSequence As Integer
+        Dim intEndSequence As Integer
         Dim strRemainder As String
 
         ' With sending to the web logger switched off, this reports success without making any
@@ -414,22 +411,22 @@ Public Class xxxclsLogFile
             Return True
         End If
 
-        f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/remote_command.php?majic=" & strKey _
+        strURL = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/remote_command.php?majic=" & strKey _
             & "&stationcode=" & Uri.EscapeDataString(StationInfo.StationCode)
 
-        If WebSend(f) Then
+        If WebSend(strURL) Then
             blnWebCommand = True
             strWebCommand = InternetStatus.strResponse
             ' InStr is 1-based and returns 0 when the marker is missing. The match is exact in
             ' case and spacing.
-            s = InStr(strWebCommand, "OK : Command: SET ")
-            If s > 0 Then
-                strRemainder = Mid(strWebCommand, s + Len("OK : Command: SET "), Len(strWebCommand) - s - Len("Command: SET "))
-                l = InStr(strRemainder, ";")
+            intStartSequence = InStr(strWebCommand, "OK : Command: SET ")
+            If intStartSequence > 0 Then
+                strRemainder = Mid(strWebCommand, intStartSequence + Len("OK : Command: SET "), Len(strWebCommand) - intStartSequence - Len("Command: SET "))
+                intEndSequence = InStr(strRemainder, ";")
                 ' Only the text before the first ';' found in the remainder is stored. With no ';'
                 ' there, RemoteCommand.strCommand keeps its previous value.
-                If l > 0 Then
-                    strRemainder = Mid(strRemainder, 1, l - 1)
+                If intEndSequence > 0 Then
+                    strRemainder = Mid(strRemainder, 1, intEndSequence - 1)
                     RemoteCommand.strCommand = strRemainder
                 End If
             End If
@@ -441,12 +438,12 @@ Public Class xxxclsLogFile
     End Function
 
     Public Function MonitorProfileCheck() As Boolean
-        Dim f As String = ""
+        Dim strURL As String = ""
         Dim strKey As String = "YOUR_WEBLOGGER_KEY"
         Dim strProfileResponse As String
         Dim retval As Boolean = True
-        Dim s As Integer
-        Dim l As Integer
+        Dim intStartSequence As Integer
+        Dim intEndSequence As Integer
         Dim strRemainder As String
 
         If Not cThisApp.blnSendToWeblogger Then
@@ -457,19 +454,19 @@ Public Class xxxclsLogFile
         StationInfo.ProfileName = "notthedefault"
         StationInfo.ProfileVersion = "20140615.1625"
 
-        f = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/monitor_profile.php?stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) _
+        strURL = cThisApp.webProtocol & AppEnvironment.strHostWebLogger & "/" & AppEnvironment.strWebLoggerPath & "/monitor_profile.php?stationcode=" & Uri.EscapeDataString(StationInfo.StationCode) _
             & "&profilename=" & Uri.EscapeDataString(StationInfo.ProfileName) _
             & "&profileversion=" & Uri.EscapeDataString(StationInfo.ProfileVersion)
 
-        If WebSend(f) Then
+        If WebSend(strURL) Then
             retval = True
             strProfileResponse = InternetStatus.strResponse
-            s = InStr(strProfileResponse, "OK : Command: SET ")
-            If s > 0 Then
-                strRemainder = Mid(strProfileResponse, s + Len("OK : Command: SET "), Len(strProfileResponse) - s - Len("Command: SET "))
-                l = InStr(strRemainder, ";")
-                If l > 0 Then
-                    strRemainder = Mid(strRemainder, 1, l - 1)
+            intStartSequence = InStr(strProfileResponse, "OK : Command: SET ")
+            If intStartSequence > 0 Then
+                strRemainder = Mid(strProfileResponse, intStartSequence + Len("OK : Command: SET "), Len(strProfileResponse) - intStartSequence - Len("Command: SET "))
+                intEndSequence = InStr(strRemainder, ";")
+                If intEndSequence > 0 Then
+                    strRemainder = Mid(strRemainder, 1, intEndSequence - 1)
                     ' Writes the same RemoteCommand.strCommand and strCommandStatus as WebCommand,
                     ' so whichever of the two runs last wins.
                     RemoteCommand.strCommand = strRemainder
