@@ -148,18 +148,18 @@ Module Module1
 
     Public Function InRange(ByVal strCardIDs As String, intChannel As Integer, _
                             intLower As Integer, intUpper As Integer) As Boolean
-        ' daniscard is vb string with semicolon separated card IDs (e.g 0;1;2)
+        ' strCardIDs is a string with semicolon separated card IDs (e.g 0;1;2)
         ' typical call : InRange("0;1", 12, 1, 3)
         ' returns true if channel 12 on card 0 or 1 is between 1 and 3
         ' card number and monitor card channel in semicolon separated format instead to numbers
         InRange = False
-        Dim daniscard_ary() As String
-        Dim s As String
+        Dim cardID_ary() As String
+        Dim strCardID As String
         Dim intCard As Integer
         Dim intSingleChannel As Integer
-        daniscard_ary = Split(strCardIDs, ";")
-        For Each s In daniscard_ary
-            intCard = Val(s)
+        cardID_ary = Split(strCardIDs, ";")
+        For Each strCardID In cardID_ary
+            intCard = Val(strCardID)
             ' Each card covers ten channels. InRange("0;1", 12, 1, 3): card 0 gives 12, outside
             ' 1..3; card 1 gives 12 - 10 = 2, inside, so the result is True. Both bounds are
             ' inclusive. Val returns 0 for an empty or non-numeric entry, so "" or a trailing ";"
@@ -173,11 +173,11 @@ Module Module1
         Next
     End Function
 
-    Public Sub check4update(Optional ByVal blnInteravtive As Boolean = False)
+    Public Sub check4update(Optional ByVal blnInteractive As Boolean = False)
         Dim myUpdater As New clsUpdate
         myUpdater.AppPath = Windows.Forms.Application.ExecutablePath
         myUpdater.DownloadURL = "https://www.velsavio.example/downloads"
-        myUpdater.Interactive = blnInteravtive
+        myUpdater.Interactive = blnInteractive
         myUpdater.Process()
     End Sub
 
@@ -185,9 +185,6 @@ Module Module1
         'get path for appdata on windows versions : vista, win7 van 32 and 64 bit
         'windows, app meta data V2
         Dim AppDataPath As String
-        Dim PrgFilesPath As String = My.Computer.FileSystem.SpecialDirectories.ProgramFiles & "\" _
-                                   & Windows.Forms.Application.CompanyName & "\" _
-                                   & Windows.Forms.Application.ProductName
         AppDataPath = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData
         AppDataPath = System.IO.Path.GetDirectoryName(AppDataPath) ' vista compensation
         Return AppDataPath
@@ -373,8 +370,6 @@ Module Module1
         Scheduler.CheckForUpdateEvery = 1 ' gives some time to complete the start up procedure
         Scheduler.CheckForUpdate = Scheduler.CheckForUpdateEvery
 
-        Dim intCount As Integer = myPerformance.monitor_count
-
         Form1.Text = cThisApp.strTitle
         InternetStatus.StatusText = "Internet status"
         InternetStatus.blnAllowed = True
@@ -418,17 +413,17 @@ Module Module1
         Form1.tmrEvery10Seconds.Enabled = True
 
 
-        Dim l As Long
-        l = myPerformance.GetAppDowntime
+        Dim lngDowntime As Long
+        lngDowntime = myPerformance.GetAppDowntime
         ' A zero or negative downtime means nothing to report. App downtime is logged as a warning
         ' and system downtime as an error.
-        If l > 0 Then
-            Log("App down for " & l & " seconds.(" & myPerformance.GetAppDowntimeString & ")", "Program", "W")
+        If lngDowntime > 0 Then
+            Log("App down for " & lngDowntime & " seconds.(" & myPerformance.GetAppDowntimeString & ")", "Program", "W")
         End If
 
-        l = myPerformance.GetSysDowntime
-        If l > 0 Then
-            Log("System down for " & l & " seconds.(" & myPerformance.GetSysDowntimeString & ")", "Program", "E")
+        lngDowntime = myPerformance.GetSysDowntime
+        If lngDowntime > 0 Then
+            Log("System down for " & lngDowntime & " seconds.(" & myPerformance.GetSysDowntimeString & ")", "Program", "E")
         End If
 
         ' Alarm state is not persisted. Every start begins with no alarm and no alarm e-mail sent.
