@@ -50,7 +50,7 @@ Public Class clsOS_Performance
   End Structure
   Private Scheduler As Scheduler_Struct
   Structure Collector_Struct
-    Dim lngCPUBusyPerecent As Long
+    Dim lngCPUBusyPercent As Long
     Dim lngCPUQueueLength As Long
 
   End Structure
@@ -71,7 +71,7 @@ Public Class clsOS_Performance
     Dim ok_text As String
 
 
-    Dim monitor_status As Integer         '0=init 1=OK, 2=Warning 3=Critical
+    Dim monitor_status As Integer         '-1=init 0=OK, 1=Warning 2=Critical
     Dim monitor_status_text As String
     Dim unit As String                    'unit - ie MB, %
 
@@ -233,13 +233,9 @@ Public Class clsOS_Performance
     SetAbstime("App", lngNow)
     SetAbstime("System", lngNow)
 
-    Dim lngAppUptime As Long
-    lngAppUptime = AppUptimeSeconds()
-    SetUptime("App", lngAppUptime)
+    SetUptime("App", AppUptimeSeconds())
 
-    Dim lngSysUptime As Long
-    lngSysUptime = SysUptimeSeconds()
-    SetUptime("System", lngSysUptime)
+    SetUptime("System", SysUptimeSeconds())
 
   End Sub
 
@@ -249,7 +245,7 @@ Public Class clsOS_Performance
     Dim i As Integer = 0
     strStatus = ""
 
-    Dim X, n As Integer
+    Dim n As Integer
     Dim strServer As String
 
     Dim entries() As String
@@ -626,8 +622,7 @@ Public Class clsOS_Performance
 
   Private Function Monitor_Process(ByVal strProcessName As String) As Long
 
-    Dim Array As System.Diagnostics.Process() = System.Diagnostics.Process.GetProcessesByName(strProcessName)
-    Return Array.Count()
+    Return System.Diagnostics.Process.GetProcessesByName(strProcessName).Count()
 
   End Function
   ' #######################  Private Highest_Severity(ByVal intStatus As Integer) ########
@@ -893,25 +888,16 @@ Public Class clsOS_Performance
 
   Private Sub AppUptime()
 
-    Dim lngUptime As Long
-    Dim dtNow As Date
-    dtNow = Date.Now
-
     ' Uptime runs from AppStarted, which is set once in the constructor.
-    lngUptime = DateDiff(DateInterval.Second, AppStarted, dtNow)
-
-    lngAppUptime = lngUptime
+    lngAppUptime = DateDiff(DateInterval.Second, AppStarted, Date.Now)
 
   End Sub
 
   Public Function UnixSeconds() As Long
 
-    Dim dtNow As Date
-    dtNow = Date.UtcNow
-
     ' Counts seconds since 1970 in UTC, so a daylight-saving or time zone change between two of
     ' these values does not shift their difference. In this class only such differences are used.
-    UnixSeconds = DateDiff(DateInterval.Second, New System.DateTime(1970, 1, 1, 0, 0, 0, 0), dtNow)
+    UnixSeconds = DateDiff(DateInterval.Second, New System.DateTime(1970, 1, 1, 0, 0, 0, 0), Date.UtcNow)
 
   End Function
   Public ReadOnly Property AppUptimeSeconds() As Long
@@ -938,9 +924,7 @@ Public Class clsOS_Performance
       Minute = sec \ 60
       sec = sec - Minute * 60
 
-      Dim TimeStr As String
-      TimeStr = Days & " " & Format(Hour, "00") & ":" & Format(Minute, "00") & ":" & Format(sec, "00")
-      AppUptimeString = TimeStr
+      AppUptimeString = Days & " " & Format(Hour, "00") & ":" & Format(Minute, "00") & ":" & Format(sec, "00")
     End Get
 
   End Property
@@ -956,11 +940,9 @@ Public Class clsOS_Performance
     Minute = Seconds \ 60
     Seconds = Seconds - Minute * 60
 
-    Dim TimeStr As String
-    TimeStr = Days & " " & Format(Hour, "00") & ":" & _
+    TimeSecondToString = Days & " " & Format(Hour, "00") & ":" & _
                Format(Minute, "00") & ":" & _
                Format(Seconds, "00")
-    TimeSecondToString = TimeStr
 
   End Function
   ' #############3 sysubtime ################
@@ -1002,10 +984,8 @@ Public Class clsOS_Performance
             sec = sec Mod (60)
             Second = sec
 
-            Dim TimeStr As String
-            TimeStr = Days & " " & Format(Hour, "00") & ":" & _
+            SysUptimeString = Days & " " & Format(Hour, "00") & ":" & _
                        Format(Minute, "00") & ":" & Format(Second, "00")
-            SysUptimeString = TimeStr
         End Get
     End Property
 
