@@ -33,7 +33,7 @@ Public Class clsUpdate
         Dim ReleasedBuild As Int32
         Dim ReleasedRevision As Int32
         Dim strOnlineInfo As String
-        Dim strVerionStoredIn As String
+        Dim strVersionStoredIn As String
         Dim strRegKey As String
         Dim strRegSubKey As String
         Dim strVersionKey As String
@@ -128,13 +128,12 @@ Public Class clsUpdate
     End Function
 
     Private Sub GetVersionFromExe()
-        Dim sFileName As String = c_FullAppPath
         Try
-            Dim FileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(sFileName)
-            c_AppInfo.InstalledMajor = FileVersionInfo.ProductMajorPart
-            c_AppInfo.InstalledMinor = FileVersionInfo.ProductMinorPart
-            c_AppInfo.InstalledBuild = FileVersionInfo.ProductBuildPart
-            c_AppInfo.InstalledRevision = FileVersionInfo.ProductPrivatePart
+            Dim myVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(c_FullAppPath)
+            c_AppInfo.InstalledMajor = myVersionInfo.ProductMajorPart
+            c_AppInfo.InstalledMinor = myVersionInfo.ProductMinorPart
+            c_AppInfo.InstalledBuild = myVersionInfo.ProductBuildPart
+            c_AppInfo.InstalledRevision = myVersionInfo.ProductPrivatePart
         Catch Exp As Exception
             c_blnSanityCheck = False
             c_ErrorMessage = "Error getting version from file. " + Exp.Message
@@ -335,35 +334,35 @@ Public Class clsUpdate
 
     'Returns true if no updates is needed
     Private Function isUpToDate() As Boolean
-        Dim VersionCheck As Boolean = False
+        Dim blnUpToDate As Boolean = False
 
         If c_AppInfo.InstalledMajor = -1 Then
-            VersionCheck = False
+            blnUpToDate = False
         ElseIf c_AppInfo.ReleasedMajor > c_AppInfo.InstalledMajor Then
-            VersionCheck = False
+            blnUpToDate = False
         ElseIf c_AppInfo.ReleasedMajor = c_AppInfo.InstalledMajor Then
             If c_AppInfo.ReleasedMinor > c_AppInfo.InstalledMinor Then
-                VersionCheck = False
+                blnUpToDate = False
             ElseIf c_AppInfo.ReleasedMinor = c_AppInfo.InstalledMinor Then
                 If c_AppInfo.ReleasedBuild > c_AppInfo.InstalledBuild Then
-                    VersionCheck = False
+                    blnUpToDate = False
                 ElseIf c_AppInfo.ReleasedBuild = c_AppInfo.InstalledBuild Then
                     If c_AppInfo.ReleasedRevision > c_AppInfo.InstalledRevision Then
-                        VersionCheck = False
+                        blnUpToDate = False
                     Else
-                        VersionCheck = True
+                        blnUpToDate = True
                     End If
                 Else
-                    VersionCheck = True
+                    blnUpToDate = True
                 End If
             Else
-                VersionCheck = True
+                blnUpToDate = True
             End If
         Else
-            VersionCheck = True
+            blnUpToDate = True
         End If
 
-        Return VersionCheck
+        Return blnUpToDate
     End Function
 
     Public Sub read_apps_ini_extra()
@@ -393,8 +392,6 @@ Public Class clsUpdate
         Dim strKey As String
         Dim strSection As String
         Dim strVersions() As String
-        Dim strArr() As String
-        Dim ua As Integer
 
         If Not c_blnSanityCheck Then Exit Sub
 
@@ -440,7 +437,7 @@ Public Class clsUpdate
                 c_ErrorMessage = "invalid version " + c_AppInfo.strReleased + " found for Application " + c_AppInfo.AppName + "in application definition file"
         End Select
         c_AppInfo.strOnlineInfo = ConfFile.GetString(strSection, "OnlineInfo", "")
-        c_AppInfo.strVerionStoredIn = ConfFile.GetString(strSection, "VersionStoredIn", "File")
+        c_AppInfo.strVersionStoredIn = ConfFile.GetString(strSection, "VersionStoredIn", "File")
         c_AppInfo.strRegKey = ConfFile.GetString(strSection, "RegistryKey", "")
         c_AppInfo.strRegSubKey = ConfFile.GetString(strSection, "RegistrySubKey", "")
         c_AppInfo.strVersionKey = ConfFile.GetString(strSection, "VersionRegistrySubKey", "")
@@ -597,18 +594,16 @@ Public Class clsUpdate
     Private Function CopyURLToFile(ByVal strURL As String, ByVal Filename As String, ByVal strDownloadSize As String) As Boolean
         'Downlad URL to file
         Dim blnOK As Boolean = True
-        Dim DownloadStr As String = String.Empty
         Try
             Dim wc = New System.Net.WebClient()
-            DownloadStr = strURL
-            wc.DownloadFile(DownloadStr, Filename)
+            wc.DownloadFile(strURL, Filename)
         Catch ex As Net.HttpListenerException
             c_blnSanityCheck = False
-            c_ErrorMessage = "Error accessing " + DownloadStr + vbCrLf + " - " + ex.Message
+            c_ErrorMessage = "Error accessing " + strURL + vbCrLf + " - " + ex.Message
             blnOK = False
         Catch ex As Exception
             c_blnSanityCheck = False
-            c_ErrorMessage = "Error accessing " + DownloadStr + vbCrLf + " - " + ex.Message
+            c_ErrorMessage = "Error accessing " + strURL + vbCrLf + " - " + ex.Message
             blnOK = False
         End Try
         Return blnOK
@@ -731,7 +726,7 @@ Public Class clsUpdate
 
         Dim ConfFile As New IniFile(c_strUpdaterINIfile)
 
-        c_lngLastChecked = CLng(DateDiff("s", CDate("1/1/1970"), Now))
+        c_lngLastChecked = DateDiff("s", CDate("1/1/1970"), Now)
 
         Dim strSection As String = "SETUP"
 
