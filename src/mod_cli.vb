@@ -24,13 +24,7 @@ Module mod_cli
         ' ---------------------------------------------------------------------------------------------------------------- -
         '
         Dim strCLI() As String = Split(strCommandLine, " ")
-        Dim str As String
-        Dim intIndex As Integer
-
-        For intIndex = 0 To strCLI.Count - 1
-        Next
-        str = strCLI(0)
-        Select Case str
+        Select Case strCLI(0)
 
             Case "MONITOR"
                 If Not cli_monitor(strCLI, intLineNumber) Then
@@ -60,7 +54,7 @@ Module mod_cli
         ' enter   : strCLI 
         '
         Dim blnReturn As Boolean
-        Dim intTimer As Integer
+        Dim intInterval As Integer
         Dim intRepeatCount As Integer
         Dim strName As String
         Dim strType As String
@@ -146,7 +140,7 @@ Module mod_cli
                            MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, cThisApp.strTitle)
                     Return False
                 Else
-                    intTimer = strResult
+                    intInterval = strResult
                 End If
                 strResult = (getValue(strCLI(8), "REPEATCOUNT"))
                 If Not blnCLI_Valid OrElse Not IsNumeric(strResult) Then
@@ -242,7 +236,7 @@ Module mod_cli
                 ' An unknown type is reported but registers nothing, and the function still
                 ' returns True.
                 If blnReturn Then
-                    myPerformance.define_monitor(intTimer, intRepeatCount, strName, strType, strInstance, strUnit, intWarning, intError, strResult, strDescription)
+                    myPerformance.define_monitor(intInterval, intRepeatCount, strName, strType, strInstance, strUnit, intWarning, intError, strResult, strDescription)
                 End If
 
             ' Other subcommands, like SHOW, are accepted without effect.
