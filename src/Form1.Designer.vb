@@ -30,7 +30,7 @@ Partial Class Form1
         Me.OptionsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.StartAtLogonToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.EmailSettingsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.TestToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.MonitorSettingsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.CheckReloadProfileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.OpenLogfileFolderToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.OpenSettingsFolderToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -83,7 +83,7 @@ Partial Class Form1
         '
         'OptionsToolStripMenuItem
         '
-        Me.OptionsToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StartAtLogonToolStripMenuItem, Me.EmailSettingsToolStripMenuItem, Me.TestToolStripMenuItem, Me.CheckReloadProfileToolStripMenuItem, Me.OpenLogfileFolderToolStripMenuItem, Me.OpenSettingsFolderToolStripMenuItem})
+        Me.OptionsToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StartAtLogonToolStripMenuItem, Me.EmailSettingsToolStripMenuItem, Me.MonitorSettingsToolStripMenuItem, Me.CheckReloadProfileToolStripMenuItem, Me.OpenLogfileFolderToolStripMenuItem, Me.OpenSettingsFolderToolStripMenuItem})
         Me.OptionsToolStripMenuItem.Name = "OptionsToolStripMenuItem"
         Me.OptionsToolStripMenuItem.Size = New System.Drawing.Size(56, 20)
         Me.OptionsToolStripMenuItem.Text = "Options"
@@ -103,12 +103,12 @@ Partial Class Form1
         Me.EmailSettingsToolStripMenuItem.Text = "Email Settings"
         Me.EmailSettingsToolStripMenuItem.Visible = False
         '
-        'TestToolStripMenuItem
+        'MonitorSettingsToolStripMenuItem
         '
-        Me.TestToolStripMenuItem.Name = "TestToolStripMenuItem"
-        Me.TestToolStripMenuItem.Size = New System.Drawing.Size(175, 22)
-        Me.TestToolStripMenuItem.Text = "Monitor Settings"
-        Me.TestToolStripMenuItem.Visible = False
+        Me.MonitorSettingsToolStripMenuItem.Name = "MonitorSettingsToolStripMenuItem"
+        Me.MonitorSettingsToolStripMenuItem.Size = New System.Drawing.Size(175, 22)
+        Me.MonitorSettingsToolStripMenuItem.Text = "Monitor Settings"
+        Me.MonitorSettingsToolStripMenuItem.Visible = False
         '
         'CheckReloadProfileToolStripMenuItem
         '
@@ -292,7 +292,7 @@ Partial Class Form1
     Friend WithEvents StartAtLogonToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripStatusLabel3 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents EmailSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents TestToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MonitorSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tmrEvery10Seconds As System.Windows.Forms.Timer
     Friend WithEvents rtbMonitorStatus As System.Windows.Forms.RichTextBox
     Friend WithEvents CheckReloadProfileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

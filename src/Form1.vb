@@ -58,32 +58,30 @@ Public Class Form1
     ''' monitors.
     ''' </summary>
     Sub display_general()
-        Dim i As Integer
-        Dim intSeverity As Integer
-        Dim str As String
+        Dim intCount As Integer
+        Dim strSeverity As String
         rtbOverallStatus.Clear()
 
-        i = myPerformance.monitor_count
-        intSeverity = myPerformance.monitor_highest_severity
+        intCount = myPerformance.monitor_count
 
         ' Severity codes run from -1 (unknown) to 2 (error). Any other value is shown as
         ' asterisks.
         Select Case myPerformance.monitor_highest_severity
             Case -1
-                str = "Unknown"
+                strSeverity = "Unknown"
             Case 0
-                str = "Normal"
+                strSeverity = "Normal"
             Case 1
-                str = "Warning"
+                strSeverity = "Warning"
             Case 2
-                str = "Error"
+                strSeverity = "Error"
             Case Else
-                str = "*******"
+                strSeverity = "*******"
         End Select
 
         rtbOverallStatus.AppendText("Overview of monitoring stationname '" & StationInfo.StationCode & "'" & ControlChars.CrLf &
                                     "ProfileName=" & myPerformance.ProfileName & " Version " & myPerformance.ProfileVersion & ControlChars.CrLf &
-                                    i & " monitors, highest severity = " & str)
+                                    intCount & " monitors, highest severity = " & strSeverity)
     End Sub
 
     ''' <summary>
@@ -93,12 +91,6 @@ Public Class Form1
     Sub display_monitors()
         Dim intCount As Integer
         Dim i As Integer
-        Dim str As String
-        Dim statustext As String = ""
-        Dim strTimeStamp As String = ""
-        Dim yesno As String = ""
-        Dim errvar As String = ""
-        Dim errlevel As String
 
         rtbMonitorStatus.Clear()
 
@@ -205,7 +197,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub TestToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TestToolStripMenuItem.Click
+    Private Sub MonitorSettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MonitorSettingsToolStripMenuItem.Click
         frmListProfile.Show()
     End Sub
 

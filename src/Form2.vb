@@ -5,7 +5,7 @@
 Public Class Form2
     Dim intCount As Integer
     Dim lblMonitors() As Label
-    Dim txtbox() As TextBox
+    Dim txtMonitors() As TextBox
     Dim cmbMonitors() As ComboBox
     Dim nud_interval() As NumericUpDown
     Dim nud_repeatcount() As NumericUpDown
@@ -29,7 +29,7 @@ Public Class Form2
     Sub add_controls(ByVal intMonitor As Integer)
         ' Preserve keeps the controls of earlier rows while each array grows by one slot per call.
         ReDim Preserve lblMonitors(intMonitor)
-        ReDim Preserve txtbox(intMonitor)
+        ReDim Preserve txtMonitors(intMonitor)
         ReDim Preserve cmbMonitors(intMonitor)
         ReDim Preserve nud_interval(intMonitor)
         ReDim Preserve nud_repeatcount(intMonitor)
@@ -50,8 +50,8 @@ Public Class Form2
         End With
 
         'De Textboxes
-        txtbox(intMonitor) = New TextBox
-        With txtbox(intMonitor)
+        txtMonitors(intMonitor) = New TextBox
+        With txtMonitors(intMonitor)
             .Name = "txtMonitor_" & intMonitor
             .Text = Module1.myPerformance.get_monitor_name(intMonitor)
             .Size = New Size(170, 20)

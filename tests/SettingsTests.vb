@@ -100,7 +100,7 @@ Public Class SettingsTests
             OnUi(Sub()
                      Dim myForm As Form1 = MainForm()
                      read_params()
-                     Raise(myForm, "TestToolStripMenuItem_Click")
+                     Raise(myForm, "MonitorSettingsToolStripMenuItem_Click")
                      Dim myList As frmListProfile = Global.Monitor.My.MyProject.Forms.frmListProfile
                      Assert.Equal(strShipped, myList.TextBox1.Text.Replace(vbCr, "").Split(CChar(vbLf)))
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The program's start and the jobs of Form1's menus that need no settings of their own.
+''' The program's start and the items of Form1's menus that need no settings of their own.
 ''' </summary>
 Public Class StartTests
 

@@ -4,7 +4,7 @@ Imports System.Threading
 
 ''' <summary>
 ''' Runs the tests' work on one UI thread, starts the program once as its own start does, and
-''' answers the message boxes that a job shows.
+''' answers the message boxes that the program shows.
 ''' </summary>
 Friend Module TestHost
     Private ReadOnly queue As New BlockingCollection(Of Action)
@@ -25,7 +25,7 @@ Friend Module TestHost
         SyncLock queue
             If uiThread Is Nothing Then
                 uiThread = New Thread(Sub()
-                                          ' A job's exception fails its test instead of waiting in a dialog.
+                                          ' An exception in the work fails its test instead of waiting in a dialog.
                                           Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
                                           For Each queued As Action In queue.GetConsumingEnumerable()
                                               queued()
