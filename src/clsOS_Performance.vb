@@ -329,9 +329,9 @@ Public Class clsOS_Performance
     Dim lngNow As Long
     lngNow = UnixSeconds()
 
-    Dim lngAppstart As Long
+    Dim lngAppAbstime As Long
     ' With no stored values, both reads give 0, so downtime becomes the full UnixSeconds count.
-    lngAppstart = GetAbstime("App")
+    lngAppAbstime = GetAbstime("App")
 
     'Check if process has run for at least one collection
     Dim lngAppUptimereg As Long
@@ -342,7 +342,7 @@ Public Class clsOS_Performance
     ' Tick. The constructor calls this before AppUptime, so lngAppUptime is still 0 and the test
     ' holds whenever a value is stored.
     If lngAppUptimereg >= lngAppUptime Then
-      appdowntime = lngNow - lngAppstart
+      appdowntime = lngNow - lngAppAbstime
 
     End If
 
