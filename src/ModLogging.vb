@@ -199,7 +199,7 @@ Module ModLogging
         If Right(strCommand, 1) = Chr(34) Then strCommand = Mid(strCommand, 1, Len(strCommand) - 1)
 
         'split command in part and obtain location code and status code
-        strFields = strCommand.Split(CChar("|"))
+        strFields = strCommand.Split("|"c)
 
         strDestination = Trim(strFields(0))
         strLocation = Trim(strFields(1))
@@ -369,20 +369,20 @@ Module ModLogging
         '      list every status
         '
 
-        Dim i, j As Integer
+        Dim i, intMaxCount As Integer
         Dim blnMonitorChanged As Boolean
         Dim strE As String = ""
         Dim strW As String = ""
         Dim strI As String = ""
         Dim strSeverity As String = "I"
 
-        j = myPerformance.monitor_count
+        intMaxCount = myPerformance.monitor_count
 
-        If j <= 0 Then Exit Sub
+        If intMaxCount <= 0 Then Exit Sub
 
         ' With blnStateChanged set, a monitor is listed only when monitor_statechanged reports
         ' a change for it.
-        For i = 1 To j
+        For i = 1 To intMaxCount
 
             blnMonitorChanged = myPerformance.monitor_statechanged(i)
 
